@@ -404,5 +404,26 @@ Namespace TransferService
         Public Function SetEinstDataAsync(ByVal request As PN_AndroidTransferClient.TransferService.EinstRequest) As Global.System.Threading.Tasks.Task(Of PN_AndroidTransferClient.TransferService.EinstResponse) Implements PN_AndroidTransferClient.TransferService.ITransferService.SetEinstDataAsync
             Return MyBase.Channel.SetEinstDataAsync(request)
         End Function
+        
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
+        Function GetVer(ByVal request As PN_AndroidTransferClient.TransferService.VerRequest) As PN_AndroidTransferClient.TransferService.VerResponse Implements PN_AndroidTransferClient.TransferService.ITransferService.GetVer
+            Return MyBase.Channel.GetVer(request)
+        End Function
+        
+        Public Function GetVer(ByVal FirmaNr As String, ByVal FirmaPW As String, ByVal VerArt As String, ByVal VerIst As String, <System.Runtime.InteropServices.OutAttribute()> ByRef VerMin As String, <System.Runtime.InteropServices.OutAttribute()> ByRef VerMsg As String) As Long
+            Dim inValue As PN_AndroidTransferClient.TransferService.VerRequest = New PN_AndroidTransferClient.TransferService.VerRequest()
+            inValue.FirmaNr = FirmaNr
+            inValue.FirmaPW = FirmaPW
+            inValue.VerArt = VerArt
+            inValue.VerIst = VerIst
+            Dim retVal As PN_AndroidTransferClient.TransferService.VerResponse = CType(Me,PN_AndroidTransferClient.TransferService.ITransferService).GetVer(inValue)
+            VerMin = retVal.VerMin
+            VerMsg = retVal.VerMsg
+            Return retVal.ErrorNr
+        End Function
+        
+        Public Function GetVerAsync(ByVal request As PN_AndroidTransferClient.TransferService.VerRequest) As Global.System.Threading.Tasks.Task(Of PN_AndroidTransferClient.TransferService.VerResponse) Implements PN_AndroidTransferClient.TransferService.ITransferService.GetVerAsync
+            Return MyBase.Channel.GetVerAsync(request)
+        End Function
     End Class
 End Namespace
