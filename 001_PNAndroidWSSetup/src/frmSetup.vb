@@ -236,6 +236,7 @@ Public Class frmSetup
         Dim bSuccess As Boolean = False
 
         ' Share settings are reread from the ini file on every click.
+        cEinst.HandwerkDir = lblHandwerkDir.Text
         cEinst.GetIniValues()
         cEinst.Status = ""
 

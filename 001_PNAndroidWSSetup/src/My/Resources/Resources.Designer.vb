@@ -520,5 +520,134 @@ Namespace My.Resources
                 Return ResourceManager.GetString("uninstall", resourceCulture)
             End Get
         End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Zeichenfolge.
+        '</summary>
+        Friend ReadOnly Property PN_AndroidWS_Service_StartStop_exe() As String
+            Get
+                Return ResourceManager.GetString("PN_AndroidWS_Service_StartStop_exe", resourceCulture)
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property BouncyCastle_Crypto() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("BouncyCastle_Crypto", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property Google_Protobuf() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("Google_Protobuf", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property K4os_Compression_LZ4() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("K4os_Compression_LZ4", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property K4os_Compression_LZ4_Streams() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("K4os_Compression_LZ4_Streams", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property K4os_Hash_xxHash() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("K4os_Hash_xxHash", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property ServiceControl() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("ServiceControl", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property System_Buffers() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("System_Buffers", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property System_Memory() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("System_Memory", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property System_Numerics_Vectors() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("System_Numerics_Vectors", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property System_Resources_Extensions() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("System_Resources_Extensions", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property System_Runtime_CompilerServices_Unsafe() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("System_Runtime_CompilerServices_Unsafe", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '<summary>
+        '  Sucht eine lokalisierte Ressource vom Typ System.Byte[].
+        '</summary>
+        Friend ReadOnly Property ZstdNet() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("ZstdNet", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
     End Module
 End Namespace
