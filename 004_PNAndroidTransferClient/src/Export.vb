@@ -59,6 +59,8 @@ Module Export
 
     Sub ExportDo(ByVal _MySQL_DB_Auftrag As String, ByVal _MySQL_DB_Projekt As String, ByVal _MySQL_DB_Adressen As String, ByVal _MySQL_DB_Arbeit As String, ByVal _MySQL_DB_Briefe As String, ByVal _MySQL_DB_Angebot As String, ByVal _MySQL_DB_Rechnung As String, ByVal _MySQL_DB_Lieferschein As String, ByVal _MySQL_DB_Gutschrift As String, ByVal _MySQL_DB_Bestellung As String, ByVal _MySQL_DB_WaBericht As String, ByVal _Port As String, ByVal _PW As String, ByVal _User As String, ByVal _Server As String, ByVal _DatenPfad As String, ByVal _EinfVar_XML As String, ByVal _MySQL_DB_Daten As String, ByVal _HandwerkPfad As String, ByVal _TempPfad As String)
 
+        If bw.IsBusy Then Exit Sub
+
         MySQL_DB_Auftrag = _MySQL_DB_Auftrag
         MySQL_DB_Projekt = _MySQL_DB_Projekt
         MySQL_DB_Adressen = _MySQL_DB_Adressen
@@ -85,6 +87,9 @@ Module Export
 
         bw.WorkerSupportsCancellation = True
         bw.WorkerReportsProgress = True
+        RemoveHandler bw.DoWork, AddressOf bw_DoWork
+        RemoveHandler bw.ProgressChanged, AddressOf bw_ProgressChanged
+        RemoveHandler bw.RunWorkerCompleted, AddressOf bw_Completed
         AddHandler bw.DoWork, AddressOf bw_DoWork
         AddHandler bw.ProgressChanged, AddressOf bw_ProgressChanged
         AddHandler bw.RunWorkerCompleted, AddressOf bw_Completed
@@ -836,7 +841,7 @@ Module Export
                     row("SachbearbeiterTel") = GetValueFromTable("Sachbearbeiter", "Tel", "Name = '" & MySqlHelper.EscapeString(row("Sachbearbeiter").ToString) & "'", MySQL_DB_Adressen)
 
                     Dim ProjektID As Integer = 0
-                    Integer.TryParse(row("ProjektID"), ProjektID)
+                    Integer.TryParse(row("ProjektID").ToString, ProjektID)
                     row("Projekt") = GetValueFromTable("Projekt", "Bez", "ProjektID = " & ProjektID, MySQL_DB_Projekt)
 
                     Integer.TryParse(row("MitarbNr").ToString, MitarbNr)
@@ -1258,7 +1263,7 @@ Module Export
 
 
                     Dim ProjektID As Integer = 0
-                    Integer.TryParse(row("ProjektID"), ProjektID)
+                    Integer.TryParse(row("ProjektID").ToString, ProjektID)
                     row("Projekt") = GetValueFromTable("Projekt", "Bez", "ProjektID = " & ProjektID, MySQL_DB_Projekt)
 
                     Integer.TryParse(row("MitarbNr").ToString, MitarbNr)
@@ -1905,6 +1910,7 @@ Module Export
             End If
 
 
+            dt_His.Clear()
             dt_His.TableName = "BelegHis"
 
             Try
@@ -2003,7 +2009,7 @@ Module Export
                 Return Nothing
             End Try
 
-            Return dt_His
+            Return dt_His.Copy()
 
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
@@ -2150,6 +2156,7 @@ Module Export
 
             If ausResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()
+                Return True
             Else
                 WriteErrorLog(ausResp.ErrorText)
             End If
