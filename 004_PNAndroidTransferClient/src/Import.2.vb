@@ -266,9 +266,7 @@ Partial Module Import
                             If CMR = "B" Then
                                 Return False
                             Else
-                                ' The insert always targets Auftrag, while the existence check
-                                ' used SQL_TableName.
-                                sqlstr = "INSERT INTO Auftrag (Nr, Datum, Abgeschlossen, Kategorie, Vortext2, Notiz, Sachbearbeiter, MitarbNr, AuftragErteiltdurch, KundenNr, Matchcode, Name1, Name2, " &
+                                sqlstr = "INSERT INTO " & SQL_TableName & " (Nr, Datum, Abgeschlossen, Kategorie, Vortext2, Notiz, Sachbearbeiter, MitarbNr, AuftragErteiltdurch, KundenNr, Matchcode, Name1, Name2, " &
                                                  " Name3, Straße, `P-PLZ`, `P-Ort`, Ansprechpartner, Objekt, Montagestelle, " &
                                                  " ObjMatchcode, ObjName1, ObjName2, ObjName3, ObjStraße, `ObjP-PLZ`, " &
                                                  " `ObjP-Ort`, ObjAnsprechpartner, NrTempMobil, StatusAbarbeitung, StatusAbarbeitungU, StatusDatumZeit, Wiedervorlage, Vortext, " &

@@ -214,6 +214,13 @@ Partial Module Import
     End Function
 
     ''' <summary>
+    ''' One row per distinct value of GroupByColumn in dt.
+    ''' </summary>
+    Private Function GroupBy(ByVal GroupByColumn As String, ByVal AggregateColumn As String, ByVal dt As DataTable) As DataTable
+        Return dt.DefaultView.ToTable(True, GroupByColumn)
+    End Function
+
+    ''' <summary>
     ''' Rows whose PosIDFirma is missing, 0 or not found in the Pos table go through the GUID sync
     ''' (full insert or update). Rows whose PosIDFirma exists only get their quantity updated.
     ''' Returns False on every path, including success.

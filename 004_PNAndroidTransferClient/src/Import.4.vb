@@ -52,10 +52,9 @@ Partial Module Import
 
                         'GUID
                         GUID = ""
-                        ' The existence check reads SQL_TableName itself (Auftrag or WaBericht),
-                        ' while the writes below go to the matching StatusAbarbeitungHis table. A
-                        ' GUID found here turns the write into an UPDATE of the history table.
-                        strSQLSelect = "SELECT GUID FROM " & SQL_TableName & " WHERE GUID = @GUID"
+                        ' A GUID found in the matching StatusAbarbeitungHis table turns the write
+                        ' into an UPDATE of that row.
+                        strSQLSelect = "SELECT GUID FROM " & SQL_TableName & "StatusAbarbeitungHis WHERE GUID = @GUID"
                         Dim dt3 = New DataTable
                         Using MyCommand As New MySqlCommand(strSQLSelect, myConnMySQL)
                             ' A null GUID is searched and written as an empty string.
@@ -102,7 +101,7 @@ Partial Module Import
                         If Not IsDBNull(row.Item("StatusBemerkungen")) Then StatusBemerkungen = row.Item("StatusBemerkungen").ToString
 
                         Dim Wiedervorlage As DateTime
-                        If Not IsDBNull(row.Item("Wiedervorlage")) Then Wiedervorlage = DateTime.ParseExact(row.Item("StatusDatumZeit").ToString, "dd.MM.yyyy HH:mm:ss", provider)
+                        If Not IsDBNull(row.Item("Wiedervorlage")) Then Wiedervorlage = DateTime.ParseExact(row.Item("Wiedervorlage").ToString, "dd.MM.yyyy HH:mm:ss", provider)
 
                         Dim Kategorie As String = ""
                         If Not IsDBNull(row.Item("Kategorie")) Then Kategorie = row.Item("Kategorie").ToString
@@ -144,8 +143,6 @@ Partial Module Import
                             'update
                             Select Case SQL_TableName
                                 Case "Auftrag"
-                                    ' If the history table holds no row with this GUID, the UPDATE
-                                    ' affects nothing and raises no error.
                                     strSQLSelect = "UPDATE AuftragStatusAbarbeitungHis SET Nr = @Nr, Status = @Status, StatusU = @StatusU, StatusDatumZeit = @StatusDatumZeit, Sachbearbeiter = @Sachbearbeiter, StatusBemerkungen = @StatusBemerkungen, Wiedervorlage = @Wiedervorlage, Kategorie = @Kategorie  WHERE GUID = @GUID"
                                 Case "WaBericht"
                                     strSQLSelect = "UPDATE WaBerichtStatusAbarbeitungHis SET Nr = @Nr, Status = @Status, StatusU = @StatusU, StatusDatumZeit = @StatusDatumZeit, Sachbearbeiter = @Sachbearbeiter, StatusBemerkungen = @StatusBemerkungen, Wiedervorlage = @Wiedervorlage, Kategorie = @Kategorie  WHERE GUID = @GUID"
@@ -268,7 +265,7 @@ Partial Module Import
                         If Not IsDBNull(row.Item("StatusBemerkungen")) Then StatusBemerkungen = row.Item("StatusBemerkungen").ToString
 
                         Dim Wiedervorlage As DateTime
-                        If Not IsDBNull(row.Item("Wiedervorlage")) Then Wiedervorlage = DateTime.ParseExact(row.Item("StatusDatumZeit").ToString, "dd.MM.yyyy HH:mm:ss", provider)
+                        If Not IsDBNull(row.Item("Wiedervorlage")) Then Wiedervorlage = DateTime.ParseExact(row.Item("Wiedervorlage").ToString, "dd.MM.yyyy HH:mm:ss", provider)
 
                         Dim Kategorie As String = ""
                         If Not IsDBNull(row.Item("Kategorie")) Then Kategorie = row.Item("Kategorie").ToString

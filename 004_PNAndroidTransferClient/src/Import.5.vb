@@ -73,7 +73,7 @@ Partial Module Import
                                       " (@Nr, @IdentNr, @Text, @Textspeicher, @VPE, @ME, @Menge, @PosEKMat, @EKMat, @PosArt, @SchadenLfdNr, @ParentID, @PE, @PosGUID) "
 
                 Else
-                    SelectQuery = "UPDATE " & SQL_TableName & "Pos SET Nr = @Nr, IdentNr = @IdentNr, Text = @Text, Textspeicher = @Textspeicher, VPE = @VPE, ME = @ME, " & _
+                    SelectQuery = "UPDATE " & SQL_TableName & "PosMat SET Nr = @Nr, IdentNr = @IdentNr, Text = @Text, Textspeicher = @Textspeicher, VPE = @VPE, ME = @ME, " & _
                         " Menge = @Menge, PosEKMat = @PosEKMat, EKMat = @EKMat, PosArt = @PosArt, SchadenLfdNr = @SchadenLfdNr, ParentID = @ParentID, PE = @PE, " & _
                         " PosGUID = @PosGUID " & _
                         " WHERE PosGUID = @PosGUID "
@@ -345,6 +345,7 @@ Partial Module Import
 
                 Dim WB_NEU As Integer
                 Integer.TryParse(GetValueFromTable("StdrdWerte", "wert", "Feld = 'ArbeitstundenMitLohnGrpText'", MySQL_DB_Daten), WB_NEU)
+                ArbeitSpeicher = row("Arbeiten").ToString
                 If WB_NEU = -1 Then
                     If Len(Text) Then ArbeitSpeicher = Text
                 End If

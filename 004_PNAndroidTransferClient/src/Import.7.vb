@@ -11,15 +11,7 @@ Imports System.Text
 Imports Newtonsoft
 Imports Newtonsoft.Json
 
-Module Import
-
-
-    Private MySQL_DB_Auftrag As String
-    Private MySQL_DB_Projekt As String
-    Private MySQL_DB_Adressen As String
-    Private PW As String
-    Private Server As String
-    Private User As String
+Partial Module Import
 
 
 #Region "Titel"
@@ -179,7 +171,7 @@ Module Import
             End Using
 
             If dtPos.Rows.Count = Nothing Then
-                Return Format(lStep, _FstNN)
+                Return CStr(lStep).PadLeft(iLen)
             Else
                 For Each _r As DataRow In dtPos.Rows
                     If Not IsDBNull(_r("PosNr")) Then
@@ -188,7 +180,7 @@ Module Import
                     End If
                 Next
                 If Len(Trim(_PosNr)) = 0 Then
-                    Return Format(lStep, _FstNN)
+                    Return CStr(lStep).PadLeft(iLen)
                 Else
                     Return StrIncLen(_PosNr, iLen, lStep)
                 End If
@@ -530,6 +522,27 @@ Module Import
         Catch ex As Exception
             Call WriteErrorLog(ex.Message & " " & ex.StackTrace)
 
+            Return False
+        End Try
+    End Function
+
+    Private Function MobilStatusBelege_Add(ByVal Belegart As String, ByVal Nr As String, ByVal MitNr As Long, ByVal Status As String, ByVal ProjektID As Long)
+        Try
+            Using _conMobilStatus As New MySqlConnection("server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB_Projekt & ";")
+                Dim _cmd As New MySqlCommand("INSERT INTO MobilStatusBelege (Belegart, BelegNr, Status, ProjektID, DatumZeit, MitarbeiterNr) " & _
+                    "VALUES (@Belegart, @BelegNr, @Status, @ProjektID, @DatumZeit, @MitarbeiterNr) ", _conMobilStatus)
+                _cmd.Parameters.AddWithValue("@Belegart", Belegart)
+                _cmd.Parameters.AddWithValue("@BelegNr", Nr)
+                _cmd.Parameters.AddWithValue("@Status", Status)
+                _cmd.Parameters.AddWithValue("@ProjektID", ProjektID)
+                _cmd.Parameters.AddWithValue("@DatumZeit", Now)
+                _cmd.Parameters.AddWithValue("@MitarbeiterNr", MitNr)
+                _conMobilStatus.Open()
+                _cmd.ExecuteScalar()
+            End Using
+            Return True
+        Catch ex As Exception
+            Call WriteErrorLog(ex.Message & " " & ex.StackTrace)
             Return False
         End Try
     End Function

@@ -32,6 +32,8 @@ Partial Module Import
 
     Public Sub ImportDo(_Server As String, _User As String, _PW As String, _MySQL_DB_Auftrag As String, _MySQL_DB_Projekt As String, _MySQL_DB_Adressen As String, _MySQL_DB_Arbeit As String,
                         _MySQL_DB_Briefe As String, _Datenpfad As String, _MySQL_DB_Daten As String, _MySQL_DB_BlgEinst As String)
+        If bwImp.IsBusy OrElse bwImpDok.IsBusy Then Exit Sub
+
         Server = _Server
         User = _User
         PW = _PW
@@ -51,18 +53,23 @@ Partial Module Import
         bwImp.WorkerSupportsCancellation = True
         bwImp.WorkerReportsProgress = True
 
+        RemoveHandler bwImp.DoWork, AddressOf bwImp_DoWork
+        RemoveHandler bwImp.ProgressChanged, AddressOf bwImp_ProgressChanged
+        RemoveHandler bwImp.RunWorkerCompleted, AddressOf bwImp_Completed
         AddHandler bwImp.DoWork, AddressOf bwImp_DoWork
         AddHandler bwImp.ProgressChanged, AddressOf bwImp_ProgressChanged
         AddHandler bwImp.RunWorkerCompleted, AddressOf bwImp_Completed
 
-        ' Both workers run at the same time and read the same module fields. RunWorkerAsync throws
-        ' if a worker is still busy, so ImportDo must not be called again until both have
-        ' finished.
+        ' Both workers run at the same time and read the same module fields. A call while either
+        ' is still busy returns at the top.
         bwImp.RunWorkerAsync()
 
         bwImpDok.WorkerSupportsCancellation = True
         bwImpDok.WorkerReportsProgress = True
 
+        RemoveHandler bwImpDok.DoWork, AddressOf bwImpDok_DoWork
+        RemoveHandler bwImpDok.ProgressChanged, AddressOf bwImpDok_ProgressChanged
+        RemoveHandler bwImpDok.RunWorkerCompleted, AddressOf bwImpDok_Completed
         AddHandler bwImpDok.DoWork, AddressOf bwImpDok_DoWork
         AddHandler bwImpDok.ProgressChanged, AddressOf bwImpDok_ProgressChanged
         AddHandler bwImpDok.RunWorkerCompleted, AddressOf bwImpDok_Completed
@@ -379,6 +386,15 @@ Partial Module Import
 
     End Sub
 
+    Private Sub bwImp_ProgressChanged(sender As Object, e As ProgressChangedEventArgs)
+
+    End Sub
+
+
+    Private Sub bwImp_Completed(sender As Object, e As RunWorkerCompletedEventArgs)
+
+    End Sub
+
 
     Private Sub bwImp_DoWork(sender As Object, e As DoWorkEventArgs)
 
@@ -500,7 +516,7 @@ Partial Module Import
                                                 MobilStatus_Add(tableNameTyp, projNrInt, dhs.MitarbeiterNr, "Eingelesen")
                                                 MobilStatusBelege_Add(tableNameTyp, projNrInt, dhs.MitarbeiterNr, "Mobil importiert", 0)
 
-                                                WriteAuftragStatusGesendet(tableNameTyp, projNrInt, "Mobil importiert")
+                                                WriteAuftragStatusGesendet(projNrInt, tableNameTyp, "Mobil importiert")
 
                                                 Dim dhsOK As New TransferService.AuftragResponse
 

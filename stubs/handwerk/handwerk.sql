@@ -139,7 +139,7 @@ CREATE TABLE DokumentDateien (DateiNr VARCHAR(64) NOT NULL PRIMARY KEY, Belegart
 
 -- ---------------------------------------------------------------- auftrag: orders, maintenance reports, fault reports
 USE hw_auftrag;
-CREATE TABLE Auftrag (Nr INT NOT NULL PRIMARY KEY, GUID VARCHAR(64) NULL, AuftragGUID VARCHAR(64) NULL,
+CREATE TABLE Auftrag (Nr INT NOT NULL PRIMARY KEY, AuftragGUID VARCHAR(64) NULL,
  Datum DATETIME NULL, Abgeschlossen DATETIME NULL, Kategorie VARCHAR(100) NULL, Vortext LONGTEXT NULL,
  Vortext2 LONGTEXT NULL, Notiz LONGTEXT NULL, Sachbearbeiter VARCHAR(100) NULL, MitarbNr INT NULL,
  AuftragErteiltdurch VARCHAR(255) NULL, KundenNr INT NULL, Matchcode VARCHAR(100) NULL, Name1 VARCHAR(255) NULL,
@@ -150,7 +150,7 @@ CREATE TABLE Auftrag (Nr INT NOT NULL PRIMARY KEY, GUID VARCHAR(64) NULL, Auftra
  `ObjP-Ort` VARCHAR(100) NULL, ObjAnsprechpartner VARCHAR(255) NULL, ObjID INT NULL, ProjektID INT NULL,
  NrTempMobil VARCHAR(50) NULL, StatusAbarbeitung VARCHAR(100) NULL, StatusAbarbeitungU VARCHAR(100) NULL,
  StatusDatumZeit DATETIME NULL, Wiedervorlage DATETIME NULL, LastUpdateFirma DATETIME NULL,
- LastUpdateMobil DATETIME NULL, Status VARCHAR(100) NULL, AutoNumStep INT NULL);
+ LastUpdateMobil DATETIME NULL, Status VARCHAR(100) NULL, AutoNumStep INT NULL DEFAULT 1);
 CREATE TABLE AuftragTitel (TitelID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, Nr INT NULL, TitelNrInt INT NULL,
  TitelNr VARCHAR(20) NULL, TitelBez VARCHAR(255) NULL, Datum DATETIME NULL);
 CREATE TABLE AuftragPos (PosID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, TitelID INT NULL, ParentID INT NULL,
