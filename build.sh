@@ -6,6 +6,14 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 
 PROJECTS=(
+    stubs/ServiceControl
+    stubs/InstallUtil
+    stubs/TransferService
+    stubs/notepad
+    004_PNAndroidTransferClient/src
+    003_PNAndroidWSServiceStartStop/src
+    002_PNAndroidWSServiceMonitor/src
+    001_PNAndroidWSSetup/src
 )
 
 for p in "${PROJECTS[@]}"; do

@@ -11,7 +11,7 @@ Imports PN_AndroidWS_Service_Monitor.TransferService
 
 Public Class PN_AndroidWS_Service_Monitor
 
-    Dim Server As String = String.Empty,
+    Friend Server As String = String.Empty,
         User As String = String.Empty,
         PW As String = String.Empty,
         Port As String = String.Empty,
