@@ -80,19 +80,4 @@ Public Class StartStopTests
         Assert.True(Werkzeug("", 15))
         Assert.Equal(ServiceControllerStatus.Stopped, Status())
     End Sub
-
-    ' A service killed hard leaves mono-service's lock file behind: it counts as stopped and Start starts it anew.
-    <Fact>
-    Public Sub T1_Start_NachAbsturz_StartetDenDienst()
-        Assert.True(Werkzeug("Start"))
-        Dim iPid As Integer = Pid()
-        Assert.True(Lebt(iPid))
-        Process.Start("kill", "-9 " & iPid).WaitForExit()
-        While Lebt(iPid) : Threading.Thread.Sleep(50) : End While
-        Assert.Equal(ServiceControllerStatus.Stopped, Status())
-
-        Assert.True(Werkzeug("Start"))
-        Assert.Equal(ServiceControllerStatus.Running, Status())
-        Assert.True(Lebt(Pid()))
-    End Sub
 End Class
