@@ -181,38 +181,4 @@ Module Installation
         End Using
     End Function
 
-    Public Sub WriteErrorLog(ByVal ErrorMessage As String)
-
-        Try
-
-            Dim AppPath As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & "\Error_Setup.txt"
-
-            If AppPath <> "" Then
-                Dim oFileInfo As New FileInfo(AppPath)
-
-                If oFileInfo.Exists Then
-                    If oFileInfo.Length > 2097152 Then
-                        Dim FehlerdateiAlt As String = oFileInfo.DirectoryName & "\" & Format(Now, "yyyy-MM-dd") & "_" & oFileInfo.Name
-                        oFileInfo.MoveTo(FehlerdateiAlt)
-                    End If
-                End If
-
-                Dim oFileStream As New FileStream(AppPath, FileMode.OpenOrCreate, FileAccess.Write)
-                Dim oStreamWriter As New StreamWriter(oFileStream)
-
-                oStreamWriter.BaseStream.Seek(0, SeekOrigin.End)
-                oStreamWriter.WriteLine()
-
-                oStreamWriter.Write(Now())
-                oStreamWriter.Write(" " & ErrorMessage & vbCrLf & "---------------------------------------------------------------------------------------------------------------------------------")
-
-                oStreamWriter.Close()
-                oFileStream.Close()
-            End If
-
-        Catch ex As Exception
-        End Try
-
-    End Sub
-
 End Module

@@ -1,5 +1,6 @@
 Imports System.IO
 
+' Error.txt neben dem laufenden Programm: Dienst und Setup (001 bindet diese Datei ein) schreiben ihre Fehler hierher.
 Module Fehlerprotokoll
 
     Public Sub WriteErrorLog(ByVal ErrorMessage As String)
