@@ -169,8 +169,8 @@ Public Class frmSetup
     End Sub
 
     ''' <summary>
-    ''' Runs off the UI thread. Exceptions are swallowed here, so the result reaches the user only
-    ''' through bSuccess and ErrorText.
+    ''' Runs off the UI thread. The result reaches the user only through bSuccess and ErrorText, so an
+    ''' exception that escapes an action is put there.
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
 
@@ -186,6 +186,8 @@ Public Class frmSetup
             End If
 
         Catch ex As Exception
+            cEinst.bSuccess = False
+            cEinst.ErrorText = ex.Message
 
         End Try
 

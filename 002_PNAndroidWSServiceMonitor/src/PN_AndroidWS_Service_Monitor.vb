@@ -281,6 +281,9 @@ Public Class PN_AndroidWS_Service_Monitor
                 VerMsg = response.VerMsg
             End If
 
+            ' Without an answer there is nothing to compare: the version item stays as it is.
+            If VerMin = "" Or VerMsg = "" Then Exit Function
+
             Dim CurrentVersion As New Version(VerIst)
             Dim VersionMin As New Version(VerMin)
             Dim VersionMsg As New Version(VerMsg)
@@ -422,7 +425,7 @@ Public Class PN_AndroidWS_Service_Monitor
 
                 If oFileInfo.Exists Then
                     If oFileInfo.Length > 2097152 Then
-                        Dim FehlerdateiAlt As String = oFileInfo.DirectoryName & "\" & Format(Now, "yyyy-MM-dd") & "_" & oFileInfo.Name
+                        Dim FehlerdateiAlt As String = oFileInfo.DirectoryName & "\" & Format(Now, "yyyy-MM-dd_HH-mm-ss") & "_" & oFileInfo.Name
                         oFileInfo.MoveTo(FehlerdateiAlt)
                     End If
                 End If

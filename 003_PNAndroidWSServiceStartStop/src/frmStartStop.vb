@@ -49,8 +49,8 @@ Public Class frmStartStop
             For Each Svc As ServiceProcess.ServiceController In ServiceProcess.ServiceController.GetServices()
                 'Check for the name of your service
                 If Svc.ServiceName = "PN_AndroidWS_Service" Then
-                    'Stop the service
-                    Svc.Stop()
+                    'Stop the service, unless it is already stopped or stopping
+                    If (Not (Svc.Status() = ServiceProcess.ServiceControllerStatus.Stopped) And Not (Svc.Status = ServiceProcess.ServiceControllerStatus.StopPending)) Then Svc.Stop()
                     Svc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
 
                 End If
@@ -93,11 +93,11 @@ Public Class frmStartStop
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Select Case sCommand
             Case "Start"
-                Label1.Text = "Starte den Dienst ..."
+                Me.Invoke(Sub() Label1.Text = "Starte den Dienst ...")
                 Call StartService()
 
             Case "Stop"
-                Label1.Text = "Beende den Dienst ..."
+                Me.Invoke(Sub() Label1.Text = "Beende den Dienst ...")
                 Call StopService()
 
             Case Else
@@ -107,7 +107,8 @@ Public Class frmStartStop
     End Sub
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
-        ' Errors have already been shown by the worker, so the tool simply closes here.
+        ' Errors of the service calls have been shown by the worker; one that escaped it is shown here.
+        If e.Error IsNot Nothing Then MsgBox(e.Error.Message & " " & e.Error.StackTrace)
         Application.Exit()
     End Sub
 End Class

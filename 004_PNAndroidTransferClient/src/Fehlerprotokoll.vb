@@ -14,7 +14,7 @@ Module Fehlerprotokoll
 
                 If oFileInfo.Exists Then
                     If oFileInfo.Length > 2097152 Then
-                        Dim FehlerdateiAlt As String = oFileInfo.DirectoryName & "\" & Format(Now, "yyyy-MM-dd") & "_" & oFileInfo.Name
+                        Dim FehlerdateiAlt As String = oFileInfo.DirectoryName & "\" & Format(Now, "yyyy-MM-dd_HH-mm-ss") & "_" & oFileInfo.Name
                         oFileInfo.MoveTo(FehlerdateiAlt)
                     End If
                 End If
