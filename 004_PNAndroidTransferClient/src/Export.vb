@@ -143,7 +143,7 @@ Module Export
 
                 dtSpool.Clear()
 
-                sSQL = "SELECT * FROM MobilSpool WHERE Gesendet = '' OR Gesendet IS NULL AND MobilApp = 'Android'"
+                sSQL = "SELECT * FROM MobilSpool WHERE (Gesendet = '' OR Gesendet IS NULL) AND MobilApp = 'Android'"
 
                 cmd = New MySqlCommand(sSQL, ConnSpool)
 
@@ -1634,6 +1634,9 @@ Module Export
                     Long.TryParse(row("KundenNr").ToString, KdnID)
                     row("ArtikelTreeID") = GetValueFromTable("Kdn", "ArtikelTreeID", "Nr = " & KdnID, MySQL_DB_Adressen)
 
+                    row("KdnNr") = row("KundenNr").ToString
+                    KdnNr = row("KdnNr").ToString
+
                     Objekt = row("Objekt").ToString
 
                     If Not IsDBNull(row("Notfall")) Then
@@ -1990,7 +1993,7 @@ Module Export
                             If TextPos.Length >= 32768 Then TextPos = sLeft(TextPos, 32768) & vbCrLf & "... Die folgenden Positionen werden nicht mehr dargestellt ..."
 
                             row("Postexte") = RemoveHTML_Tags(TextPos)
-                            row("AuftragText") = RemoveHTML_Tags(row("AuftragText").ToString)
+                            row("AuftragText") = RemoveHTML_Tags(Dr("Vortext").ToString)
 
                             row("Notiz") = Dr("Notiz").ToString
 
@@ -2129,6 +2132,7 @@ Module Export
                     Catch ex As Exception
                         If connDokumente.State <> ConnectionState.Closed Then connDokumente.Close()
                         WriteErrorLog(ex.Message & " " & ex.StackTrace)
+                        Return False
                     End Try
                 End Using
             End Using

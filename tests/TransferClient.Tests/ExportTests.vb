@@ -47,6 +47,7 @@ Public Class ExportTests
 
         Dim Json As String = File.ReadAllText(VonFirma("Auftraege", "7", AuftragNr & ".json"))
         Assert.Contains("Ventil", Json)
+        Assert.Contains("""KdnNr"": ""100""", Json)
         If Belegart <> "BuO_Auftrag" Then Assert.Contains("Auftrag fuer Hans Meier", Json)
         Assert.Equal("Gesendet", U.Wert("hw_projekt", "SELECT Status FROM Mobilstatus WHERE Tabelle = @p0 AND KeyID = @p1 AND MitArbNr = 7", Belegart, Nr))
         Assert.Equal("Mobil gesendet", U.Wert("hw_projekt", "SELECT Status FROM MobilStatusBelege WHERE Belegart = @p0 AND BelegNr = @p1", Belegart, Nr))
@@ -57,15 +58,19 @@ Public Class ExportTests
     <Fact>
     Public Sub Dokument_geht_mit_Dateiinhalt_an_den_Webservice()
         File.WriteAllText(Path.Combine(U.ErpPfad, "Daten", "Dokumente", "skizze.txt"), "Skizze")
-        U.Sql("hw_briefe", "INSERT INTO DokumentDateien (DateiNr, Belegart, BelegNr, MitarbNr, DatumZeit, DateiName) VALUES ('dok-1', 'Auftrag', 501, 7, NOW(), 'skizze.txt')")
+        U.Sql("hw_briefe", "INSERT INTO DokumentDateien (DateiNr, Belegart, BelegNr, MitarbNr, DatumZeit, DateiName) VALUES ('dok-1', 'Auftrag', 501, 7, NOW(), 'skizze.txt'), ('dok-2', 'Auftrag', 501, 7, NOW(), 'fehlt.txt')")
         Spool("Dokument", "dok-1")
+        Spool("Dokument", "dok-2")
         U.ExportLaufen()
 
         Dim Json As String = File.ReadAllText(VonFirma("Dokumente", "7", "dok-1.json"))
         Assert.Contains(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("Skizze")), Json)
         Assert.Contains("""A501""", Json)
         Assert.Equal("Gesendet", U.Wert("hw_projekt", "SELECT Status FROM Mobilstatus WHERE Tabelle = 'Dokument' AND KeyID = 'dok-1'"))
-        Assert.Equal(0, Ungesendet())
+        ' a document whose file is missing is not sent and stays in the spool
+        Assert.False(File.Exists(VonFirma("Dokumente", "7", "dok-2.json")))
+        Assert.Equal("", U.Wert("hw_projekt", "SELECT Status FROM Mobilstatus WHERE KeyID = 'dok-2'"))
+        Assert.Equal(1, Ungesendet())
     End Sub
 
     <Fact>
@@ -102,17 +107,24 @@ Public Class ExportTests
         Assert.Equal(0, Ungesendet())
     End Sub
 
-    ' Both orders of one customer go in one run, each with the customer's document history.
+    ' The orders of one customer go in one run, each with the customer's document history and its texts.
     <Fact>
-    Public Sub Zwei_Auftraege_eines_Kunden_in_einem_Lauf()
+    Public Sub Auftraege_eines_Kunden_in_einem_Lauf()
         Auftrag("Auftrag", 501)
         Auftrag("WaBericht", 601)
+        Auftrag("BuO_Auftrag", 701)
         Spool("Auftrag", "501")
         Spool("WaBericht", "601")
+        Spool("BuO_Auftrag", "701")
         U.ExportLaufen()
 
         Assert.Equal("", U.Fehlertext())
         Assert.Contains("WaBericht 601", File.ReadAllText(VonFirma("Auftraege", "7", "W601.json")))
+        For Each Datei As String In {"W601.json", "701.json"}
+            Dim His As Newtonsoft.Json.Linq.JToken = Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(VonFirma("Auftraege", "7", Datei)))("BelegHis")
+            Assert.NotNull(His)
+            Assert.Contains(His, Function(r) r("BelegartNr").ToString = "Auftrag 501" AndAlso r("AuftragText").ToString = "Auftrag fuer {KdnName1}")
+        Next
         Assert.Equal(0, Ungesendet())
     End Sub
 
