@@ -134,7 +134,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -275,7 +275,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -356,7 +356,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -425,7 +425,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -504,7 +504,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -624,7 +624,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim sSQL As String = "INSERT INTO Mobilstatus (Tabelle, KeyID, Datum, MitArbNr, Status) VALUES (@Tabelle, @KeyID, @Datum, @MitArbNr, @Status) "
 
@@ -659,7 +659,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim sSQL As String = "INSERT INTO MobilStatusBelege (Belegart, BelegNr, Status, ProjektID, DatumZeit, MitarbeiterNr) VALUES (@Belegart, @BelegNr, @Status, @ProjektID, @DatumZeit, @MitarbeiterNr) "
 
@@ -754,11 +754,11 @@ Module Export
             & " FROM AuftragStatusAbarbeitungHis " _
             & " WHERE Nr = " & CInt(Nr)
 
-            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim connAuftrag As New MySqlConnection(sConnSpoolAuftrag)
-            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim connAdressen As New MySqlConnection(sConnSpoolAdressen)
-            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";"
+            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";" & "port=" & Port & ";"
             Dim connArbeit As New MySqlConnection(sConnSpoolArbeit)
 
             Dim ds As New DataSet
@@ -1076,7 +1076,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim sSQL As String = ""
             If Belegart <> "BuO_Auftrag" Then
@@ -1113,7 +1113,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim sSQL As String = "UPDATE " & Table & " SET PosGUID = @PosGUID WHERE PosID = @PosID "
             Using cmd As New MySqlCommand(sSQL, ConnSpool)
@@ -1174,11 +1174,11 @@ Module Export
 
 
 
-            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim connAuftrag As New MySqlConnection(sConnSpoolAuftrag)
-            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim connAdressen As New MySqlConnection(sConnSpoolAdressen)
-            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";"
+            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";" & "port=" & Port & ";"
             Dim connArbeit As New MySqlConnection(sConnSpoolArbeit)
 
             Dim ds As New DataSet
@@ -1529,11 +1529,11 @@ Module Export
             & " FROM BuO_AuftragStatusHistorie " _
             & " WHERE Nr = " & CInt(Nr)
 
-            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim connAuftrag As New MySqlConnection(sConnSpoolAuftrag)
-            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim connAdressen As New MySqlConnection(sConnSpoolAdressen)
-            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";"
+            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";" & "port=" & Port & ";"
             Dim connArbeit As New MySqlConnection(sConnSpoolArbeit)
 
             Dim ds As New DataSet
@@ -1939,7 +1939,7 @@ Module Export
 
                     If sTableCopy = "" Then Debug.Print("stop")
 
-                    Dim ConnTitel As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & sTableCopy & ";"
+                    Dim ConnTitel As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & sTableCopy & ";" & "port=" & Port & ";"
                     Dim ConnPosTitel As New MySqlConnection(ConnTitel)
                     Dim CmdTitel As New MySqlCommand
                     Dim DaTitel As New MySqlDataAdapter
@@ -2044,7 +2044,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
 
             Dim ConnSpool As New MySqlConnection(sConnSpool)
 
@@ -2092,7 +2092,7 @@ Module Export
                 & "FROM DokumentDateien " _
                 & "WHERE DateiNr = '" & MySqlHelper.EscapeString(Nr) & "'"
 
-            Dim sConnSpoolDokumente As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Briefe & ";"
+            Dim sConnSpoolDokumente As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Briefe & ";" & "port=" & Port & ";"
             Dim connDokumente As New MySqlConnection(sConnSpoolDokumente)
 
             Dim ds As New DataSet
@@ -2195,7 +2195,7 @@ Module Export
 
         Try
             Dim Result As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim dt As New DataTable
             Dim sSql As String

@@ -17,7 +17,7 @@ Module Stammdaten
     Dim AlleMitarbeiter As Boolean
     Dim Tabelle As String
     Dim ExportFilter As String
-    Public Sub ExportStammdaten(_Server As String, _User As String, _PW As String, _Port As String, _MySQL_DB As String, _Delete As Boolean, _Tabelle As String, _ExportFilter As String, _Mitarbeiter As String, _AlleMitarbeiter As Boolean)
+    Public Function ExportStammdaten(_Server As String, _User As String, _PW As String, _Port As String, _MySQL_DB As String, _Delete As Boolean, _Tabelle As String, _ExportFilter As String, _Mitarbeiter As String, _AlleMitarbeiter As Boolean, _Firma As String, _FirmaPW As String) As Boolean
         Server = _Server
         User = _User
         PW = _PW
@@ -28,11 +28,13 @@ Module Stammdaten
         ExportFilter = _ExportFilter
         Mitarbeiter = _Mitarbeiter
         AlleMitarbeiter = _AlleMitarbeiter
-        Export_Tabelle()
+        Firma = _Firma
+        FirmaPW = _FirmaPW
+        Return Export_Tabelle()
 
-    End Sub
+    End Function
     Public Function Export_Tabelle() As Boolean
-        Dim ConStr As String = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB & ";"
+        Dim ConStr As String = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB & ";port=" & Port & ";"
         Dim con As MySqlConnection = New MySqlConnection(ConStr)
         Dim dt As DataTable = New DataTable
         Using con
@@ -79,7 +81,12 @@ Module Stammdaten
                 Dim srep As New TransferService.StammResponse
                 srep = Service.StammFromFirmaToServer(sr)
 
-                Return True
+                If srep.ErrorNr <> 99 Then
+                    Return True
+                Else
+                    WriteErrorLog(srep.ErrorText)
+                    Return False
+                End If
             Else
                 Return False
             End If

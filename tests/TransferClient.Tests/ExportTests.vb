@@ -4,12 +4,15 @@ Public Class ExportTests
     Implements IDisposable
 
     ReadOnly U As New Testumgebung()
+    Dim Weiterleitung As Net.Sockets.TcpListener
+    Dim Weitergeleitet As Integer
 
     Public Sub New()
         U.Sql("hw_adressen", "INSERT INTO Kdn (Nr, Tel1) VALUES (100, '0711-1'); INSERT INTO Mitarb (Nr, Name1) VALUES (7, 'Max Monteur')")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If Weiterleitung IsNot Nothing Then Weiterleitung.Stop()
         U.Dispose()
     End Sub
 
@@ -146,6 +149,53 @@ Public Class ExportTests
         Assert.False(File.Exists(VonFirma("Stamm", "zME.json")))
         Assert.Equal(3, Ungesendet())
     End Sub
+
+    ' The database on another port (a forwarder in front of MariaDB counts what it passes on): the export and the
+    ' older Stammdaten.ExportStammdaten reach it there; ExportStammdaten sends with the company's number and password
+    ' and tells whether the web service took the data.
+    <Fact>
+    Public Sub Datenbank_an_anderem_Port()
+        Dim Port As String = DatenbankWeiterleiten().ToString
+        Dim Ini As String = Path.Combine(U.ErpPfad, "hw2000.ini")
+        File.WriteAllText(Ini, File.ReadAllText(Ini).Replace("Port=3306", "Port=" & Port))
+        U.Sql("hw_blgeinst", "INSERT INTO Lohnarten (LohnartNr, Bez) VALUES ('10', 'Geselle')")
+        Spool("Lohnart")
+        U.ExportLaufen()
+
+        Assert.Contains("Geselle", File.ReadAllText(VonFirma("Stamm", "Lohnarten.json")))
+        Assert.Equal(0, Ungesendet())
+        Assert.NotEqual(0, Weitergeleitet)
+
+        File.Delete(VonFirma("Stamm", "Lohnarten.json"))
+        Weitergeleitet = 0
+        Directory.CreateDirectory(Path.Combine(U.TempPfad, "TEMP"))
+        Dim S As String = U.Ini("SQLServer", "Server"), B As String = U.Ini("SQLServer", "User"), P As String = U.Ini("SQLServer", "PASSWORD")
+        Assert.True(PN_AndroidTransferClient.Stammdaten.ExportStammdaten(S, B, P, Port, "hw_blgeinst", False, "Lohnarten", "", "", True, Testumgebung.Firma, "geheim"))
+        Assert.Contains("Geselle", File.ReadAllText(VonFirma("Stamm", "Lohnarten.json")))
+        Assert.NotEqual(0, Weitergeleitet)
+        Assert.False(PN_AndroidTransferClient.Stammdaten.ExportStammdaten(S, B, P, Port, "hw_blgeinst", False, "Lohnarten", "", "", True, Testumgebung.Firma, "falsch"))
+    End Sub
+
+    ' Passes each connection to a free port of this machine on to MariaDB's port 3306; returns that port.
+    Private Function DatenbankWeiterleiten() As Integer
+        Weiterleitung = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Weiterleitung.Start()
+        Dim T As New Threading.Thread(
+            Sub()
+                Try
+                    Do
+                        Dim Client As Net.Sockets.TcpClient = Weiterleitung.AcceptTcpClient()
+                        Threading.Interlocked.Increment(Weitergeleitet)
+                        Dim Db As New Net.Sockets.TcpClient("127.0.0.1", 3306)
+                        Client.GetStream().CopyToAsync(Db.GetStream()).ContinueWith(Sub(a) Db.Close())
+                        Db.GetStream().CopyToAsync(Client.GetStream()).ContinueWith(Sub(a) Client.Close())
+                    Loop
+                Catch ex As Exception
+                End Try
+            End Sub) With {.IsBackground = True}
+        T.Start()
+        Return CType(Weiterleitung.LocalEndpoint, Net.IPEndPoint).Port
+    End Function
 
     ' A refused password is logged once a run, and the row stays in the spool for the next run.
     <Fact>
