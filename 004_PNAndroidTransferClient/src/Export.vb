@@ -163,6 +163,7 @@ Module Export
 
                 Dim fiEinfVar As New FileInfo(EinfVar_XML)
                 If fiEinfVar.Exists Then
+                    ds_EinfVar.Clear()
                     ds_EinfVar.ReadXml(EinfVar_XML)
                 Else
                     WriteErrorLog("EinfVar-XML Datei nicht gefunden")
@@ -327,6 +328,7 @@ Module Export
 
                     Dim StammResp As New StammResponse
                     StammResp = ITS.StammFromFirmaToServer(StammReq)
+                    CType(ITS, ServiceModel.ICommunicationObject).Close()
 
                     If StammResp.ErrorNr <> 99 Then
                         MobilStatus_SetGesendetDate()
@@ -379,7 +381,7 @@ Module Export
                     dt_MitarbMob.Columns.Add("MitarbeiterName")
                     Dim MitarbNr As Long
                     For Each row As DataRow In dt_MitarbMob.Rows
-                        If Not IsDBNull(row.Item("MitArbNr")) Then Long.TryParse(row.Item("MitArbNr").ToString, MitarbNr)
+                        If Not IsDBNull(row.Item("MitArbNr")) Then Long.TryParse(row.Item("MitArbNr").ToString, MitarbNr) Else MitarbNr = 0
                         row.BeginEdit()
                         row("MitarbeiterName") = GetValueFromTable("Mitarb", "Name1", "Nr = " & MitarbNr, MySQL_DB_Adressen)
                         row.EndEdit()
@@ -407,6 +409,7 @@ Module Export
             EinstReq.Tabelle = "Mitarbeiter"
             Dim EinstResp As New EinstResponse
             EinstResp = ITS.SetEinstData(EinstReq)
+            CType(ITS, ServiceModel.ICommunicationObject).Close()
 
             If EinstResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()
@@ -486,6 +489,7 @@ Module Export
             EinstReq.Tabelle = "Einst"
             Dim EinstResp As New EinstResponse
             EinstResp = ITS.SetEinstData(EinstReq)
+            CType(ITS, ServiceModel.ICommunicationObject).Close()
 
             If EinstResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()
@@ -607,6 +611,7 @@ Module Export
             statusReq.StatusFolge = statusFolgeString
             Dim statusResp As New StatusResponse
             statusResp = ITS.StatusFromFirmaToServer(statusReq)
+            CType(ITS, ServiceModel.ICommunicationObject).Close()
 
             If statusResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()
@@ -1049,6 +1054,7 @@ Module Export
 
                     Dim ausResp As New AuftragResponse
                     ausResp = ITS.AuftragFromFirmaToServer(ausReq)
+                    CType(ITS, ServiceModel.ICommunicationObject).Close()
 
                     If ausResp.ErrorNr <> 99 Then
                         MobilStatus_SetGesendetDate()
@@ -1469,6 +1475,7 @@ Module Export
 
                     Dim ausResp As New AuftragResponse
                     ausResp = ITS.AuftragFromFirmaToServer(ausReq)
+                    CType(ITS, ServiceModel.ICommunicationObject).Close()
 
                     If ausResp.ErrorNr <> 99 Then
                         MobilStatus_SetGesendetDate()
@@ -1822,6 +1829,7 @@ Module Export
 
                     Dim ausResp As New AuftragResponse
                     ausResp = ITS.AuftragFromFirmaToServer(ausReq)
+                    CType(ITS, ServiceModel.ICommunicationObject).Close()
 
                     If ausResp.ErrorNr <> 99 Then
                         MobilStatus_SetGesendetDate()
@@ -2157,6 +2165,7 @@ Module Export
 
             Dim ausResp As New DokumentResponse
             ausResp = ITS.DokumentFromFirmaToServer(DokuReq)
+            CType(ITS, ServiceModel.ICommunicationObject).Close()
 
             If ausResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()

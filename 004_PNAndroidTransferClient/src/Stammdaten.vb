@@ -80,6 +80,7 @@ Module Stammdaten
                 sr.AlleMitarbeiter = AlleMitarbeiter
                 Dim srep As New TransferService.StammResponse
                 srep = Service.StammFromFirmaToServer(sr)
+                CType(Service, ICommunicationObject).Close()
 
                 If srep.ErrorNr <> 99 Then
                     Return True
