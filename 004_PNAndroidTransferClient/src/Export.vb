@@ -134,7 +134,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -143,7 +143,7 @@ Module Export
 
                 dtSpool.Clear()
 
-                sSQL = "SELECT * FROM MobilSpool WHERE Gesendet = '' OR Gesendet IS NULL AND MobilApp = 'Android'"
+                sSQL = "SELECT * FROM MobilSpool WHERE (Gesendet = '' OR Gesendet IS NULL) AND MobilApp = 'Android'"
 
                 cmd = New MySqlCommand(sSQL, ConnSpool)
 
@@ -163,6 +163,7 @@ Module Export
 
                 Dim fiEinfVar As New FileInfo(EinfVar_XML)
                 If fiEinfVar.Exists Then
+                    ds_EinfVar.Clear()
                     ds_EinfVar.ReadXml(EinfVar_XML)
                 Else
                     WriteErrorLog("EinfVar-XML Datei nicht gefunden")
@@ -275,7 +276,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -327,6 +328,7 @@ Module Export
 
                     Dim StammResp As New StammResponse
                     StammResp = ITS.StammFromFirmaToServer(StammReq)
+                    CType(ITS, ServiceModel.ICommunicationObject).Close()
 
                     If StammResp.ErrorNr <> 99 Then
                         MobilStatus_SetGesendetDate()
@@ -356,7 +358,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -379,7 +381,7 @@ Module Export
                     dt_MitarbMob.Columns.Add("MitarbeiterName")
                     Dim MitarbNr As Long
                     For Each row As DataRow In dt_MitarbMob.Rows
-                        If Not IsDBNull(row.Item("MitArbNr")) Then Long.TryParse(row.Item("MitArbNr").ToString, MitarbNr)
+                        If Not IsDBNull(row.Item("MitArbNr")) Then Long.TryParse(row.Item("MitArbNr").ToString, MitarbNr) Else MitarbNr = 0
                         row.BeginEdit()
                         row("MitarbeiterName") = GetValueFromTable("Mitarb", "Name1", "Nr = " & MitarbNr, MySQL_DB_Adressen)
                         row.EndEdit()
@@ -407,6 +409,7 @@ Module Export
             EinstReq.Tabelle = "Mitarbeiter"
             Dim EinstResp As New EinstResponse
             EinstResp = ITS.SetEinstData(EinstReq)
+            CType(ITS, ServiceModel.ICommunicationObject).Close()
 
             If EinstResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()
@@ -425,7 +428,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -486,6 +489,7 @@ Module Export
             EinstReq.Tabelle = "Einst"
             Dim EinstResp As New EinstResponse
             EinstResp = ITS.SetEinstData(EinstReq)
+            CType(ITS, ServiceModel.ICommunicationObject).Close()
 
             If EinstResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()
@@ -504,7 +508,7 @@ Module Export
 
         Try
             Dim sSQL As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim cmd As MySqlCommand
             Dim da As MySqlDataAdapter
@@ -607,6 +611,7 @@ Module Export
             statusReq.StatusFolge = statusFolgeString
             Dim statusResp As New StatusResponse
             statusResp = ITS.StatusFromFirmaToServer(statusReq)
+            CType(ITS, ServiceModel.ICommunicationObject).Close()
 
             If statusResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()
@@ -624,7 +629,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim sSQL As String = "INSERT INTO Mobilstatus (Tabelle, KeyID, Datum, MitArbNr, Status) VALUES (@Tabelle, @KeyID, @Datum, @MitArbNr, @Status) "
 
@@ -659,7 +664,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim sSQL As String = "INSERT INTO MobilStatusBelege (Belegart, BelegNr, Status, ProjektID, DatumZeit, MitarbeiterNr) VALUES (@Belegart, @BelegNr, @Status, @ProjektID, @DatumZeit, @MitarbeiterNr) "
 
@@ -754,11 +759,11 @@ Module Export
             & " FROM AuftragStatusAbarbeitungHis " _
             & " WHERE Nr = " & CInt(Nr)
 
-            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim connAuftrag As New MySqlConnection(sConnSpoolAuftrag)
-            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim connAdressen As New MySqlConnection(sConnSpoolAdressen)
-            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";"
+            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";" & "port=" & Port & ";"
             Dim connArbeit As New MySqlConnection(sConnSpoolArbeit)
 
             Dim ds As New DataSet
@@ -1049,6 +1054,7 @@ Module Export
 
                     Dim ausResp As New AuftragResponse
                     ausResp = ITS.AuftragFromFirmaToServer(ausReq)
+                    CType(ITS, ServiceModel.ICommunicationObject).Close()
 
                     If ausResp.ErrorNr <> 99 Then
                         MobilStatus_SetGesendetDate()
@@ -1076,7 +1082,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim sSQL As String = ""
             If Belegart <> "BuO_Auftrag" Then
@@ -1113,7 +1119,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim sSQL As String = "UPDATE " & Table & " SET PosGUID = @PosGUID WHERE PosID = @PosID "
             Using cmd As New MySqlCommand(sSQL, ConnSpool)
@@ -1174,11 +1180,11 @@ Module Export
 
 
 
-            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim connAuftrag As New MySqlConnection(sConnSpoolAuftrag)
-            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim connAdressen As New MySqlConnection(sConnSpoolAdressen)
-            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";"
+            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";" & "port=" & Port & ";"
             Dim connArbeit As New MySqlConnection(sConnSpoolArbeit)
 
             Dim ds As New DataSet
@@ -1469,6 +1475,7 @@ Module Export
 
                     Dim ausResp As New AuftragResponse
                     ausResp = ITS.AuftragFromFirmaToServer(ausReq)
+                    CType(ITS, ServiceModel.ICommunicationObject).Close()
 
                     If ausResp.ErrorNr <> 99 Then
                         MobilStatus_SetGesendetDate()
@@ -1529,11 +1536,11 @@ Module Export
             & " FROM BuO_AuftragStatusHistorie " _
             & " WHERE Nr = " & CInt(Nr)
 
-            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";"
+            Dim sConnSpoolAuftrag As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Auftrag & ";" & "port=" & Port & ";"
             Dim connAuftrag As New MySqlConnection(sConnSpoolAuftrag)
-            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";"
+            Dim sConnSpoolAdressen As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Adressen & ";" & "port=" & Port & ";"
             Dim connAdressen As New MySqlConnection(sConnSpoolAdressen)
-            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";"
+            Dim sConnSpoolArbeit As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Arbeit & ";" & "port=" & Port & ";"
             Dim connArbeit As New MySqlConnection(sConnSpoolArbeit)
 
             Dim ds As New DataSet
@@ -1633,6 +1640,9 @@ Module Export
                     Dim KdnID As Long = 0
                     Long.TryParse(row("KundenNr").ToString, KdnID)
                     row("ArtikelTreeID") = GetValueFromTable("Kdn", "ArtikelTreeID", "Nr = " & KdnID, MySQL_DB_Adressen)
+
+                    row("KdnNr") = row("KundenNr").ToString
+                    KdnNr = row("KdnNr").ToString
 
                     Objekt = row("Objekt").ToString
 
@@ -1819,6 +1829,7 @@ Module Export
 
                     Dim ausResp As New AuftragResponse
                     ausResp = ITS.AuftragFromFirmaToServer(ausReq)
+                    CType(ITS, ServiceModel.ICommunicationObject).Close()
 
                     If ausResp.ErrorNr <> 99 Then
                         MobilStatus_SetGesendetDate()
@@ -1936,7 +1947,7 @@ Module Export
 
                     If sTableCopy = "" Then Debug.Print("stop")
 
-                    Dim ConnTitel As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & sTableCopy & ";"
+                    Dim ConnTitel As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & sTableCopy & ";" & "port=" & Port & ";"
                     Dim ConnPosTitel As New MySqlConnection(ConnTitel)
                     Dim CmdTitel As New MySqlCommand
                     Dim DaTitel As New MySqlDataAdapter
@@ -1990,7 +2001,7 @@ Module Export
                             If TextPos.Length >= 32768 Then TextPos = sLeft(TextPos, 32768) & vbCrLf & "... Die folgenden Positionen werden nicht mehr dargestellt ..."
 
                             row("Postexte") = RemoveHTML_Tags(TextPos)
-                            row("AuftragText") = RemoveHTML_Tags(row("AuftragText").ToString)
+                            row("AuftragText") = RemoveHTML_Tags(Dr("Vortext").ToString)
 
                             row("Notiz") = Dr("Notiz").ToString
 
@@ -2041,7 +2052,7 @@ Module Export
 
         Try
 
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Projekt & ";" & "port=" & Port & ";"
 
             Dim ConnSpool As New MySqlConnection(sConnSpool)
 
@@ -2089,7 +2100,7 @@ Module Export
                 & "FROM DokumentDateien " _
                 & "WHERE DateiNr = '" & MySqlHelper.EscapeString(Nr) & "'"
 
-            Dim sConnSpoolDokumente As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Briefe & ";"
+            Dim sConnSpoolDokumente As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB_Briefe & ";" & "port=" & Port & ";"
             Dim connDokumente As New MySqlConnection(sConnSpoolDokumente)
 
             Dim ds As New DataSet
@@ -2129,6 +2140,7 @@ Module Export
                     Catch ex As Exception
                         If connDokumente.State <> ConnectionState.Closed Then connDokumente.Close()
                         WriteErrorLog(ex.Message & " " & ex.StackTrace)
+                        Return False
                     End Try
                 End Using
             End Using
@@ -2153,6 +2165,7 @@ Module Export
 
             Dim ausResp As New DokumentResponse
             ausResp = ITS.DokumentFromFirmaToServer(DokuReq)
+            CType(ITS, ServiceModel.ICommunicationObject).Close()
 
             If ausResp.ErrorNr <> 99 Then
                 MobilStatus_SetGesendetDate()
@@ -2191,7 +2204,7 @@ Module Export
 
         Try
             Dim Result As String
-            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB & ";"
+            Dim sConnSpool As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & MySQL_DB & ";" & "port=" & Port & ";"
             Dim ConnSpool As New MySqlConnection(sConnSpool)
             Dim dt As New DataTable
             Dim sSql As String

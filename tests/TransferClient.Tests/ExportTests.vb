@@ -4,12 +4,15 @@ Public Class ExportTests
     Implements IDisposable
 
     ReadOnly U As New Testumgebung()
+    Dim Weiterleitung As Net.Sockets.TcpListener
+    Dim Weitergeleitet As Integer
 
     Public Sub New()
         U.Sql("hw_adressen", "INSERT INTO Kdn (Nr, Tel1) VALUES (100, '0711-1'); INSERT INTO Mitarb (Nr, Name1) VALUES (7, 'Max Monteur')")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If Weiterleitung IsNot Nothing Then Weiterleitung.Stop()
         U.Dispose()
     End Sub
 
@@ -47,6 +50,7 @@ Public Class ExportTests
 
         Dim Json As String = File.ReadAllText(VonFirma("Auftraege", "7", AuftragNr & ".json"))
         Assert.Contains("Ventil", Json)
+        Assert.Contains("""KdnNr"": ""100""", Json)
         If Belegart <> "BuO_Auftrag" Then Assert.Contains("Auftrag fuer Hans Meier", Json)
         Assert.Equal("Gesendet", U.Wert("hw_projekt", "SELECT Status FROM Mobilstatus WHERE Tabelle = @p0 AND KeyID = @p1 AND MitArbNr = 7", Belegart, Nr))
         Assert.Equal("Mobil gesendet", U.Wert("hw_projekt", "SELECT Status FROM MobilStatusBelege WHERE Belegart = @p0 AND BelegNr = @p1", Belegart, Nr))
@@ -57,15 +61,19 @@ Public Class ExportTests
     <Fact>
     Public Sub Dokument_geht_mit_Dateiinhalt_an_den_Webservice()
         File.WriteAllText(Path.Combine(U.ErpPfad, "Daten", "Dokumente", "skizze.txt"), "Skizze")
-        U.Sql("hw_briefe", "INSERT INTO DokumentDateien (DateiNr, Belegart, BelegNr, MitarbNr, DatumZeit, DateiName) VALUES ('dok-1', 'Auftrag', 501, 7, NOW(), 'skizze.txt')")
+        U.Sql("hw_briefe", "INSERT INTO DokumentDateien (DateiNr, Belegart, BelegNr, MitarbNr, DatumZeit, DateiName) VALUES ('dok-1', 'Auftrag', 501, 7, NOW(), 'skizze.txt'), ('dok-2', 'Auftrag', 501, 7, NOW(), 'fehlt.txt')")
         Spool("Dokument", "dok-1")
+        Spool("Dokument", "dok-2")
         U.ExportLaufen()
 
         Dim Json As String = File.ReadAllText(VonFirma("Dokumente", "7", "dok-1.json"))
         Assert.Contains(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("Skizze")), Json)
         Assert.Contains("""A501""", Json)
         Assert.Equal("Gesendet", U.Wert("hw_projekt", "SELECT Status FROM Mobilstatus WHERE Tabelle = 'Dokument' AND KeyID = 'dok-1'"))
-        Assert.Equal(0, Ungesendet())
+        ' a document whose file is missing is not sent and stays in the spool
+        Assert.False(File.Exists(VonFirma("Dokumente", "7", "dok-2.json")))
+        Assert.Equal("", U.Wert("hw_projekt", "SELECT Status FROM Mobilstatus WHERE KeyID = 'dok-2'"))
+        Assert.Equal(1, Ungesendet())
     End Sub
 
     <Fact>
@@ -102,17 +110,24 @@ Public Class ExportTests
         Assert.Equal(0, Ungesendet())
     End Sub
 
-    ' Both orders of one customer go in one run, each with the customer's document history.
+    ' The orders of one customer go in one run, each with the customer's document history and its texts.
     <Fact>
-    Public Sub Zwei_Auftraege_eines_Kunden_in_einem_Lauf()
+    Public Sub Auftraege_eines_Kunden_in_einem_Lauf()
         Auftrag("Auftrag", 501)
         Auftrag("WaBericht", 601)
+        Auftrag("BuO_Auftrag", 701)
         Spool("Auftrag", "501")
         Spool("WaBericht", "601")
+        Spool("BuO_Auftrag", "701")
         U.ExportLaufen()
 
         Assert.Equal("", U.Fehlertext())
         Assert.Contains("WaBericht 601", File.ReadAllText(VonFirma("Auftraege", "7", "W601.json")))
+        For Each Datei As String In {"W601.json", "701.json"}
+            Dim His As Newtonsoft.Json.Linq.JToken = Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(VonFirma("Auftraege", "7", Datei)))("BelegHis")
+            Assert.NotNull(His)
+            Assert.Contains(His, Function(r) r("BelegartNr").ToString = "Auftrag 501" AndAlso r("AuftragText").ToString = "Auftrag fuer {KdnName1}")
+        Next
         Assert.Equal(0, Ungesendet())
     End Sub
 
@@ -134,6 +149,53 @@ Public Class ExportTests
         Assert.False(File.Exists(VonFirma("Stamm", "zME.json")))
         Assert.Equal(3, Ungesendet())
     End Sub
+
+    ' The database on another port (a forwarder in front of MariaDB counts what it passes on): the export and the
+    ' older Stammdaten.ExportStammdaten reach it there; ExportStammdaten sends with the company's number and password
+    ' and tells whether the web service took the data.
+    <Fact>
+    Public Sub Datenbank_an_anderem_Port()
+        Dim Port As String = DatenbankWeiterleiten().ToString
+        Dim Ini As String = Path.Combine(U.ErpPfad, "hw2000.ini")
+        File.WriteAllText(Ini, File.ReadAllText(Ini).Replace("Port=3306", "Port=" & Port))
+        U.Sql("hw_blgeinst", "INSERT INTO Lohnarten (LohnartNr, Bez) VALUES ('10', 'Geselle')")
+        Spool("Lohnart")
+        U.ExportLaufen()
+
+        Assert.Contains("Geselle", File.ReadAllText(VonFirma("Stamm", "Lohnarten.json")))
+        Assert.Equal(0, Ungesendet())
+        Assert.NotEqual(0, Weitergeleitet)
+
+        File.Delete(VonFirma("Stamm", "Lohnarten.json"))
+        Weitergeleitet = 0
+        Directory.CreateDirectory(Path.Combine(U.TempPfad, "TEMP"))
+        Dim S As String = U.Ini("SQLServer", "Server"), B As String = U.Ini("SQLServer", "User"), P As String = U.Ini("SQLServer", "PASSWORD")
+        Assert.True(PN_AndroidTransferClient.Stammdaten.ExportStammdaten(S, B, P, Port, "hw_blgeinst", False, "Lohnarten", "", "", True, Testumgebung.Firma, "geheim"))
+        Assert.Contains("Geselle", File.ReadAllText(VonFirma("Stamm", "Lohnarten.json")))
+        Assert.NotEqual(0, Weitergeleitet)
+        Assert.False(PN_AndroidTransferClient.Stammdaten.ExportStammdaten(S, B, P, Port, "hw_blgeinst", False, "Lohnarten", "", "", True, Testumgebung.Firma, "falsch"))
+    End Sub
+
+    ' Passes each connection to a free port of this machine on to MariaDB's port 3306; returns that port.
+    Private Function DatenbankWeiterleiten() As Integer
+        Weiterleitung = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Weiterleitung.Start()
+        Dim T As New Threading.Thread(
+            Sub()
+                Try
+                    Do
+                        Dim Client As Net.Sockets.TcpClient = Weiterleitung.AcceptTcpClient()
+                        Threading.Interlocked.Increment(Weitergeleitet)
+                        Dim Db As New Net.Sockets.TcpClient("127.0.0.1", 3306)
+                        Client.GetStream().CopyToAsync(Db.GetStream()).ContinueWith(Sub(a) Db.Close())
+                        Db.GetStream().CopyToAsync(Client.GetStream()).ContinueWith(Sub(a) Client.Close())
+                    Loop
+                Catch ex As Exception
+                End Try
+            End Sub) With {.IsBackground = True}
+        T.Start()
+        Return CType(Weiterleitung.LocalEndpoint, Net.IPEndPoint).Port
+    End Function
 
     ' A refused password is logged once a run, and the row stays in the spool for the next run.
     <Fact>
