@@ -207,7 +207,7 @@ CREATE VIEW WaBerichtPos AS SELECT * FROM hw_auftrag.WaBerichtPos;
 -- documents read by the order export's document history (BelegHis_*)
 USE hw_angebot;
 CREATE TABLE Angebot (Nr INT NOT NULL PRIMARY KEY, Datum DATETIME NULL, KundenNr INT NULL, Objekt VARCHAR(255) NULL,
- MitarbNr INT NULL, ProjektID INT NULL, Notiz LONGTEXT NULL);
+ MitarbNr INT NULL, ProjektID INT NULL, Notiz LONGTEXT NULL, Vortext LONGTEXT NULL);
 CREATE TABLE AngebotTitel (TitelID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, Nr INT NULL);
 CREATE TABLE AngebotPos (PosID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, TitelID INT NULL, Menge DOUBLE NULL,
  ME VARCHAR(20) NULL, Text TEXT NULL);
