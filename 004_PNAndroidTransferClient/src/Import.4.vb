@@ -87,7 +87,7 @@ Partial Module Import
                         Dim StatusU As String = ""
                         If Not IsDBNull(row.Item("StatusU")) Then StatusU = row.Item("StatusU").ToString
 
-                        Dim StatusDatumZeit As DateTime
+                        Dim StatusDatumZeit As DateTime = Nothing
                         ' The text must be "dd.MM.yyyy HH:mm:ss" exactly, with day first and a
                         ' 24-hour clock. Any other form throws FormatException, which the outer
                         ' Catch logs. A null value leaves DateTime.MinValue, and that value is
@@ -100,7 +100,7 @@ Partial Module Import
                         Dim StatusBemerkungen As String = ""
                         If Not IsDBNull(row.Item("StatusBemerkungen")) Then StatusBemerkungen = row.Item("StatusBemerkungen").ToString
 
-                        Dim Wiedervorlage As DateTime
+                        Dim Wiedervorlage As DateTime = Nothing
                         If Not IsDBNull(row.Item("Wiedervorlage")) Then Wiedervorlage = DateTime.ParseExact(row.Item("Wiedervorlage").ToString, "dd.MM.yyyy HH:mm:ss", provider)
 
                         Dim Kategorie As String = ""
@@ -224,7 +224,7 @@ Partial Module Import
                         Dim Status As String = ""
                         If Not IsDBNull(row.Item("Status")) Then Status = row.Item("Status").ToString
 
-                        Dim StatusDatumZeit As DateTime
+                        Dim StatusDatumZeit As DateTime = Nothing
                         ' StatusDatumZeit is part of the key. A null value leaves
                         ' DateTime.MinValue, so all rows with the same Nr and status but no time
                         ' collapse onto one record.
@@ -264,7 +264,7 @@ Partial Module Import
                         Dim StatusBemerkungen As String = ""
                         If Not IsDBNull(row.Item("StatusBemerkungen")) Then StatusBemerkungen = row.Item("StatusBemerkungen").ToString
 
-                        Dim Wiedervorlage As DateTime
+                        Dim Wiedervorlage As DateTime = Nothing
                         If Not IsDBNull(row.Item("Wiedervorlage")) Then Wiedervorlage = DateTime.ParseExact(row.Item("Wiedervorlage").ToString, "dd.MM.yyyy HH:mm:ss", provider)
 
                         Dim Kategorie As String = ""
@@ -416,7 +416,7 @@ Partial Module Import
                     Else
                         '        nur Menge synchronisieren
 
-                        Dim Menge As Double
+                        Dim Menge As Double = 0
                         ' Double.TryParse without a provider uses the current culture and allows
                         ' thousands separators. Under an invariant culture "2,5" becomes 25, and
                         ' under German "2.5" becomes 25. A null or unparsable Menge leaves 0, and

@@ -165,25 +165,25 @@ Partial Module Import
                         End Using
                         If Not IsDBNull(row("ArbeitszeitGUID")) Then GUID = row("ArbeitszeitGUID").ToString
 
-                        Dim MitarbeiterNr As Integer
+                        Dim MitarbeiterNr As Integer = 0
                         If Not IsDBNull(row("MitarbNr")) Then Integer.TryParse(row("MitarbNr"), MitarbeiterNr)
 
                         Dim Arbeiten As String = ""
                         If Not IsDBNull(row("Arbeiten")) Then Arbeiten = row("Arbeiten").ToString
 
-                        Dim VonZeit As DateTime
+                        Dim VonZeit As DateTime = Nothing
                         If Not IsDBNull(row("VonDatumZeit")) Then DateTime.TryParse(row("VonDatumZeit"), VonZeit)
 
-                        Dim VonDatum As DateTime
+                        Dim VonDatum As DateTime = Nothing
                         If Not IsDBNull(row("VonDatumZeit")) Then DateTime.TryParse(row("VonDatumZeit"), VonDatum)
 
-                        Dim BisZeit As DateTime
+                        Dim BisZeit As DateTime = Nothing
                         If Not IsDBNull(row("BisDatumZeit")) Then DateTime.TryParse(row("BisDatumZeit"), BisZeit)
 
-                        Dim Stunden As Double
+                        Dim Stunden As Double = 0
                         If Not IsDBNull(row("Stunden")) Then Double.TryParse(row("Stunden").ToString, Stunden)
 
-                        Dim Pause As DateTime
+                        Dim Pause As DateTime = Nothing
                         If Not IsDBNull(row("Pause")) Then DateTime.TryParse(row("Pause"), Pause)
 
                         Dim LohnartNr As String = ""

@@ -323,19 +323,19 @@ Partial Module Import
             For Each _rAppoint In dt.Rows
                 Using _conAdresse
                     Dim TabName As String, BelegNr As String
-                    Dim MitarbeiterNr As Integer
+                    Dim MitarbeiterNr As Integer = 0
                     Dim MitarbText As String
-                    Dim VonDatum As DateTime
-                    Dim BisDatum As DateTime
-                    Dim BisZeit As DateTime
-                    Dim VonZeit As DateTime
+                    Dim VonDatum As DateTime = Nothing
+                    Dim BisDatum As DateTime = Nothing
+                    Dim BisZeit As DateTime = Nothing
+                    Dim VonZeit As DateTime = Nothing
                     Dim Suchbegriff As String
                     Dim Beschreibung As String
-                    Dim MeldeDatumZeit As DateTime
+                    Dim MeldeDatumZeit As DateTime = Nothing
                     Dim KzGanztaegig As Integer
                     Dim Ort As String
                     Dim EintragsNr As String
-                    Dim LastUpdated As DateTime
+                    Dim LastUpdated As DateTime = Nothing
 
                     BelegNr = _rAppoint("AuftragNr").ToString
 
