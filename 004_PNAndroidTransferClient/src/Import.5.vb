@@ -92,7 +92,7 @@ Partial Module Import
                     InsertCommand.Parameters.AddWithValue("@Menge", Menge)
                     InsertCommand.Parameters.AddWithValue("@PosEKMat", EK * Menge)
                     InsertCommand.Parameters.AddWithValue("@EKMat", EK)
-                    InsertCommand.Parameters.AddWithValue("@PosArt", "Normal")
+                    InsertCommand.Parameters.AddWithValue("@PosArt", PosArt)
                     InsertCommand.Parameters.AddWithValue("@SchadenLfdNr", 1)
                     InsertCommand.Parameters.AddWithValue("@ParentID", 0)
                     InsertCommand.Parameters.AddWithValue("@PE", 1)

@@ -247,6 +247,17 @@ Partial Module Import
                 row("BelegEK") = myRound(EKLohn, 2) + myRound(EKMat, 2) + myRound(EKFremd, 2)
                 row.EndEdit()
 
+                ' The sums are written back to the order.
+                Using mySQLconnectionUpdate As New MySqlConnection(conSQLstr)
+                    Using mySqlCommand As New MySqlCommand("UPDATE BuO_Auftrag SET BelegStunden = @BelegStunden, BelegEKLohn = @BelegEKLohn, BelegVK = @BelegVK, BelegEKMat = @BelegEKMat, BelegEKFremd = @BelegEKFremd, BelegEK = @BelegEK WHERE Nr = @Nr", mySQLconnectionUpdate)
+                        For Each Feld As String In {"BelegStunden", "BelegEKLohn", "BelegVK", "BelegEKMat", "BelegEKFremd", "BelegEK", "Nr"}
+                            mySqlCommand.Parameters.AddWithValue("@" & Feld, row(Feld))
+                        Next
+                        mySQLconnectionUpdate.Open()
+                        mySqlCommand.ExecuteScalar()
+                    End Using
+                End Using
+
             Next
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
