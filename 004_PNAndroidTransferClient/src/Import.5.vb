@@ -261,7 +261,7 @@ Partial Module Import
     Private Function Arbeitszeit_LohnUpdate(ByVal ArbeitszeitGUID As String)
         Try
             Dim SQL_DB As String
-            SQL_DB = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB_BlgEinst & ";"
+            SQL_DB = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB_Arbeit & ";"
             Dim MySqlConnection_BlgEinst As New MySqlConnection(SQL_DB)
 
             Dim SelectTable As New DataTable
@@ -311,7 +311,7 @@ Partial Module Import
                 End If
                 If LohnGrp = 0 Then
                     Dim LohnGrpText As String = LohnGrp
-                    Dim LohnG As Integer = row("LohnGrp").ToString
+                    Dim LohnG As Integer = Val(row("LohnGrp").ToString)
                     Integer.TryParse(LohnGrpText, LohnG)
                 End If
                 Dim Lohn As Double
@@ -329,7 +329,7 @@ Partial Module Import
                 KzStd = GetKzSTDLohnarten(LohnartNrStunde)
 
                 If Not KzStd = -1 Then
-                    If LohnartAufschlag = -1 Then
+                    If LohnartAufschlag <> 0 Then
                         Lohn = (Lohn * LohnartAufschlag) / 100
                         EKLohn = (EKLohn * LohnartAufschlag) / 100
                     Else
