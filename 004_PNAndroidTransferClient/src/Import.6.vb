@@ -77,6 +77,7 @@ Partial Module Import
 
                 Double.TryParse(row("VKLohnProStd").ToString, _VKLohnProStd)
             Next
+            Return True
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
         End Try
