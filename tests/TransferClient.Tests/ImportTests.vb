@@ -122,6 +122,29 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub Mehrzeiliger_BuO_Auftrag_mit_Summen()
+        Bestand()
+        U.Sql("hw_blgeinst", "INSERT INTO Lohnarten (LohnartNr, KzStd, Aufschlagsatz) VALUES ('2', 0, 25)")
+        Dim ds As DataSet = Auftrag("700", "B", {New Object() {"700", "0", "0", "1", "0", "Leckortung", "1", "0", "85", "700-a"}})
+        ' a second row in each table, with its own wage type, position type, and fields left empty
+        ds.Tables("AuftragPosMat").Rows.Add("700", "0", "2", "Fremdleistung", "1", "20", "700-mat2", "Fremd")
+        ds.Tables("Arbeitszeit").Rows.Add("700", "700-zeit2", "7", "2026-12-15T20:00:00", "2026-12-15T22:00:00", Nothing, "2", "Nachtzuschlag", "2")
+        ds.Tables("Termin").Rows.Add("700", "700-ter2")
+        ds.Tables("AuftragStatusHis").Rows.Add("700", "700-his2", "Offen")
+        Bereitlegen("Auftraege", "700", ds)
+
+        U.ImportLaufen()
+
+        ' Fremd material as sent; the surcharge wage type at 25 % of the group's 38 for 2 h; empty fields stay empty
+        ' instead of taking the previous row's values; the order's sums saved
+        Assert.Equal("Normal,Fremd", U.Wert("hw_auftrag", "SELECT GROUP_CONCAT(PosArt ORDER BY ID) FROM BuO_AuftragPosMat"))
+        Assert.Equal("00:30 133|00:00 19", U.Wert("hw_arbeit", "SELECT GROUP_CONCAT(CONCAT(TIME_FORMAT(Pause, '%H:%i'), ' ', IFNULL(DMGesamt, '-')) ORDER BY ID SEPARATOR '|') FROM Arbeitsbericht"))
+        Assert.Equal("7,0", U.Wert("hw_adressen", "SELECT GROUP_CONCAT(MitarbeiterNr ORDER BY ID) FROM KalenderTermine"))
+        Assert.Equal("2026,1", U.Wert("hw_auftrag", "SELECT GROUP_CONCAT(YEAR(StatusDatumZeit) ORDER BY ID) FROM BuO_AuftragStatusHistorie"))
+        Assert.Equal("85|14|20", U.Wert("hw_auftrag", "SELECT CONCAT(BelegVK, '|', BelegEKMat, '|', BelegEKFremd) FROM BuO_Auftrag WHERE Nr = 700"))
+    End Sub
+
+    <Fact>
     Public Sub Unbekannter_Typ_und_neuer_BuO_Auftrag_bleiben_liegen()
         Dim x As String = Bereitlegen("Auftraege", "X5", Auftrag("X5", "X", {}))
         Dim b As String = Bereitlegen("Auftraege", "701", Auftrag("701", "B", {}))
