@@ -92,7 +92,7 @@ Partial Module Import
                     InsertCommand.Parameters.AddWithValue("@Menge", Menge)
                     InsertCommand.Parameters.AddWithValue("@PosEKMat", EK * Menge)
                     InsertCommand.Parameters.AddWithValue("@EKMat", EK)
-                    InsertCommand.Parameters.AddWithValue("@PosArt", "Normal")
+                    InsertCommand.Parameters.AddWithValue("@PosArt", PosArt)
                     InsertCommand.Parameters.AddWithValue("@SchadenLfdNr", 1)
                     InsertCommand.Parameters.AddWithValue("@ParentID", 0)
                     InsertCommand.Parameters.AddWithValue("@PE", 1)
@@ -165,25 +165,25 @@ Partial Module Import
                         End Using
                         If Not IsDBNull(row("ArbeitszeitGUID")) Then GUID = row("ArbeitszeitGUID").ToString
 
-                        Dim MitarbeiterNr As Integer
+                        Dim MitarbeiterNr As Integer = 0
                         If Not IsDBNull(row("MitarbNr")) Then Integer.TryParse(row("MitarbNr"), MitarbeiterNr)
 
                         Dim Arbeiten As String = ""
                         If Not IsDBNull(row("Arbeiten")) Then Arbeiten = row("Arbeiten").ToString
 
-                        Dim VonZeit As DateTime
+                        Dim VonZeit As DateTime = Nothing
                         If Not IsDBNull(row("VonDatumZeit")) Then DateTime.TryParse(row("VonDatumZeit"), VonZeit)
 
-                        Dim VonDatum As DateTime
+                        Dim VonDatum As DateTime = Nothing
                         If Not IsDBNull(row("VonDatumZeit")) Then DateTime.TryParse(row("VonDatumZeit"), VonDatum)
 
-                        Dim BisZeit As DateTime
+                        Dim BisZeit As DateTime = Nothing
                         If Not IsDBNull(row("BisDatumZeit")) Then DateTime.TryParse(row("BisDatumZeit"), BisZeit)
 
-                        Dim Stunden As Double
+                        Dim Stunden As Double = 0
                         If Not IsDBNull(row("Stunden")) Then Double.TryParse(row("Stunden").ToString, Stunden)
 
-                        Dim Pause As DateTime
+                        Dim Pause As DateTime = Nothing
                         If Not IsDBNull(row("Pause")) Then DateTime.TryParse(row("Pause"), Pause)
 
                         Dim LohnartNr As String = ""
@@ -261,7 +261,7 @@ Partial Module Import
     Private Function Arbeitszeit_LohnUpdate(ByVal ArbeitszeitGUID As String)
         Try
             Dim SQL_DB As String
-            SQL_DB = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB_BlgEinst & ";"
+            SQL_DB = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB_Arbeit & ";"
             Dim MySqlConnection_BlgEinst As New MySqlConnection(SQL_DB)
 
             Dim SelectTable As New DataTable
@@ -311,7 +311,7 @@ Partial Module Import
                 End If
                 If LohnGrp = 0 Then
                     Dim LohnGrpText As String = LohnGrp
-                    Dim LohnG As Integer = row("LohnGrp").ToString
+                    Dim LohnG As Integer = Val(row("LohnGrp").ToString)
                     Integer.TryParse(LohnGrpText, LohnG)
                 End If
                 Dim Lohn As Double
@@ -329,7 +329,7 @@ Partial Module Import
                 KzStd = GetKzSTDLohnarten(LohnartNrStunde)
 
                 If Not KzStd = -1 Then
-                    If LohnartAufschlag = -1 Then
+                    If LohnartAufschlag <> 0 Then
                         Lohn = (Lohn * LohnartAufschlag) / 100
                         EKLohn = (EKLohn * LohnartAufschlag) / 100
                     Else

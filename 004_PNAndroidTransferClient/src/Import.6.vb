@@ -77,6 +77,7 @@ Partial Module Import
 
                 Double.TryParse(row("VKLohnProStd").ToString, _VKLohnProStd)
             Next
+            Return True
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
         End Try
@@ -246,6 +247,17 @@ Partial Module Import
                 ' gives 6.00, not the 6.01 that rounding the total would give.
                 row("BelegEK") = myRound(EKLohn, 2) + myRound(EKMat, 2) + myRound(EKFremd, 2)
                 row.EndEdit()
+
+                ' The sums are written back to the order.
+                Using mySQLconnectionUpdate As New MySqlConnection(conSQLstr)
+                    Using mySqlCommand As New MySqlCommand("UPDATE BuO_Auftrag SET BelegStunden = @BelegStunden, BelegEKLohn = @BelegEKLohn, BelegVK = @BelegVK, BelegEKMat = @BelegEKMat, BelegEKFremd = @BelegEKFremd, BelegEK = @BelegEK WHERE Nr = @Nr", mySQLconnectionUpdate)
+                        For Each Feld As String In {"BelegStunden", "BelegEKLohn", "BelegVK", "BelegEKMat", "BelegEKFremd", "BelegEK", "Nr"}
+                            mySqlCommand.Parameters.AddWithValue("@" & Feld, row(Feld))
+                        Next
+                        mySQLconnectionUpdate.Open()
+                        mySqlCommand.ExecuteScalar()
+                    End Using
+                End Using
 
             Next
         Catch ex As Exception
