@@ -252,7 +252,7 @@ Partial Module Import
                     ' All dates from the device must match "dd.MM.yyyy HH:mm:ss", e.g. "05.03.2021
                     ' 14:30:00". Any other format throws, and the outer Catch then returns False.
                     ' For a null field the variable is not assigned, so its current value is what
-                    ' gets written.
+                    ' gets written; only a null closing date is written as NULL.
                     If Not IsDBNull(row("LastUpdateMobil")) Then LastUpdateMobil = DateTime.ParseExact(row("LastUpdateMobil").ToString, "dd.MM.yyyy HH:mm:ss", culture)
                     If Not IsDBNull(row("LastUpdateFirma")) Then LastUpdateFirma = DateTime.ParseExact(row("LastUpdateFirma").ToString, "dd.MM.yyyy HH:mm:ss", culture)
 
@@ -321,7 +321,7 @@ Partial Module Import
                             'mappen in datatable
                             comm.Parameters.AddWithValue("@Nr", aufNr)
                             comm.Parameters.AddWithValue("@Datum", d1)
-                            comm.Parameters.AddWithValue("@Abgeschlossen", d2)
+                            comm.Parameters.AddWithValue("@Abgeschlossen", If(IsDBNull(row("AbgeschlossenDat")), DBNull.Value, CObj(d2)))
                             comm.Parameters.AddWithValue("@Kategorie", Kategorie)
                             ' The parameters bound here must match the chosen SQL text. @Vortext
                             ' and @NrTempMobil appear only in the non-"B" statements.
@@ -390,6 +390,7 @@ Partial Module Import
 
                                         Dim Response As New TransferService.AuftragNrChangeResponse
                                         Response = ws.SetNewAuftragNrFromFirma(wsRequest)
+                                        ws.Close()
 
                                         ' A service error is only logged. The row is already
                                         ' written, and True is still returned.
