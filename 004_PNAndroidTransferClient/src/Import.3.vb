@@ -4,9 +4,10 @@ Partial Module Import
 
     ''' <summary>
     ''' Returns the next free order number. It starts from the 'AuftragNr' value in BelegNr in the
-    ''' BlgEinst database, then counts upward until no Auftrag row has that number. Example: stored
-    ''' value 100, with orders 100 and 101 present, returns 102. Nothing is written back to BelegNr
-    ''' here. Any database error returns 0, so callers must treat 0 as failure.
+    ''' BlgEinst database, then counts upward until no Auftrag row (and for "W" no WaBericht row)
+    ''' has that number. Example: stored value 100, with orders 100 and 101 present, returns 102.
+    ''' Nothing is written back to BelegNr here. Any database error returns 0, so callers must
+    ''' treat 0 as failure.
     ''' </summary>
     Private Function getAuftragNr(ByVal AuftragArt As String) As Integer
         Try
@@ -67,9 +68,9 @@ Partial Module Import
 
             Using ConnBlgEinst
                 ' Each candidate number costs one open, query and close round trip. The loop only
-                ' ends when a number has no Auftrag row, or on an error, which returns 0.
+                ' ends when a number has no row, or on an error, which returns 0.
                 Do Until cancel = True
-                    Using myCommand As New MySqlCommand("SELECT * FROM Auftrag WHERE Nr = @Nr", ConnBlgEinst)
+                    Using myCommand As New MySqlCommand("SELECT Nr FROM Auftrag WHERE Nr = @Nr" & If(AuftragArt = "W", " UNION ALL SELECT Nr FROM WaBericht WHERE Nr = @Nr", ""), ConnBlgEinst)
 
                         myCommand.Parameters.AddWithValue("@Nr", retAuftragNr)
 
@@ -241,7 +242,7 @@ Partial Module Import
 
                 ' Rows are written in this order, so new position numbers are generated in the
                 ' same sequence.
-                If Not SQL_TableName = "Buo_Auftrag" Then
+                If Not SQL_TableName = "BuO_Auftrag" Then
                     dvTemp.Sort = "PosNrInt ASC"
                 Else
                     dvTemp.Sort = "PosID ASC"

@@ -114,8 +114,8 @@ Partial Module Import
 
             If AufListResponse.ErrorNr = 0 Then
                 ' If List is Nothing, this line throws and the outer Catch ends the run after
-                ' logging. An exception from any per-item service call below also ends the whole
-                ' loop, because those calls sit outside the inner Try.
+                ' logging. An exception from DokumentFromServerToFirma below also ends the whole
+                ' loop, because that call sits outside the inner Try.
                 If AufListResponse.List.Length > 0 Then
 
                     For Each strDokID As String In AufListResponse.List
@@ -140,20 +140,21 @@ Partial Module Import
 
                                     Dim AuftragNr As String = dhsDok.AuftragNr
 
-                                    ImportDo_SyncDokument(resultDataSet.Tables("DokumentDatei"))
+                                    ' Only a stored document is recorded and its pickup confirmed;
+                                    ' any other stays waiting at the service for the next run.
+                                    If ImportDo_SyncDokument(resultDataSet.Tables("DokumentDatei")) Then
 
-                                    MobilStatus_Add("DokumentDateien", strDokID, dhsDok.MitarbeiterNr, "Eingelesen")
-                                    MobilStatusBelege_Add("DokumentDateien", strDokID, dhsDok.MitarbeiterNr, "Mobil importiert", 0)
+                                        MobilStatus_Add("DokumentDateien", strDokID, dhsDok.MitarbeiterNr, "Eingelesen")
+                                        MobilStatusBelege_Add("DokumentDateien", strDokID, dhsDok.MitarbeiterNr, "Mobil importiert", 0)
+
+                                        Dim dhsDokOK As New TransferService.DokumentResponse
+                                        dhsDokOK = dataTransfer.SetFirmaDokumentAbgeholtOK(dhrDok)
+
+                                    End If
 
                                 Catch ex As Exception
                                     WriteErrorLog(ex.Message & " " & ex.StackTrace)
                                 End Try
-
-                                ' Pickup is confirmed outside the inner Try, so it is sent even
-                                ' when the import above threw and was only logged. The Boolean
-                                ' returned by ImportDo_SyncDokument is not checked either.
-                                Dim dhsDokOK As New TransferService.DokumentResponse
-                                dhsDokOK = dataTransfer.SetFirmaDokumentAbgeholtOK(dhrDok)
 
                             End If
                         End If

@@ -67,13 +67,14 @@ Public Class ImportTests
         Bestand()
         Dim a As String = Bereitlegen("Auftraege", "A990", Auftrag("A990", "A", {New Object() {"A990", "30", "40", "0", "1", "Ventil", "3", "0", "0", "A990-a"}, New Object() {"A990", "30", "0", "0", "2", "Düse", "1", "8", "14", "A990-b"}}))
         Dim w As String = Bereitlegen("Auftraege", "W90001", Auftrag("W90001", "W", {}))
+        Dim w2 As String = Bereitlegen("Auftraege", "W90002", Auftrag("W90002", "W", {}))
         Dim b As String = Bereitlegen("Auftraege", "700", Auftrag("700", "B", {New Object() {"700", "0", "0", "1", "0", "Leckortung", "1", "0", "85", "700-a"}}))
 
         U.ImportLaufen()
 
-        ' W: new on the device, so it gets the next free number (BelegNr 1000 is taken), which goes back to the web service
-        Assert.Equal("W90001", U.Wert("hw_auftrag", "SELECT NrTempMobil FROM WaBericht WHERE Nr = 1001 AND ProjektID = 2"))
-        Assert.True(File.Exists(Path.Combine(U.WsDaten, Testumgebung.Firma, "VonFirma", "Auftraege", "7", "W1001.json")))
+        ' W: new on the device, so each gets the next free number (BelegNr 1000 is taken, then the first one's), which goes back to the web service
+        Assert.Equal("W90001,W90002", U.Wert("hw_auftrag", "SELECT GROUP_CONCAT(NrTempMobil ORDER BY NrTempMobil) FROM WaBericht WHERE Nr IN (1001, 1002) AND ProjektID = 2"))
+        Assert.True(File.Exists(Path.Combine(U.WsDaten, Testumgebung.Firma, "VonFirma", "Auftraege", "7", "W1001.json")) AndAlso File.Exists(Path.Combine(U.WsDaten, Testumgebung.Firma, "VonFirma", "Auftraege", "7", "W1002.json")))
         ' A: the order, the quantity of the office's position, a new position numbered under its title, history, time with wage, appointment
         Assert.Equal("Erledigt|Mobil importiert", U.Wert("hw_auftrag", "SELECT CONCAT(StatusAbarbeitung, '|', Status) FROM Auftrag WHERE Nr = 990"))
         Assert.Equal("3|1|  1", U.Wert("hw_auftrag", "SELECT GROUP_CONCAT(Menge, IFNULL(CONCAT('|', PosNr), '') ORDER BY PosID SEPARATOR '|') FROM AuftragPos WHERE TitelID = 30"))
@@ -84,9 +85,9 @@ Public Class ImportTests
         Assert.Equal("85|14", U.Wert("hw_auftrag", "SELECT CONCAT(p.PosVK, '|', m.PosEKMat) FROM BuO_AuftragPos p JOIN BuO_AuftragPosMat m ON m.Nr = p.Nr WHERE p.Nr = 700"))
         Assert.Equal("Erledigt|Mobil importiert", U.Wert("hw_auftrag", "SELECT CONCAT(h.StatusAbarbeitung, '|', b.Mobilstatus) FROM BuO_AuftragStatusHistorie h JOIN BuO_Auftrag b ON b.Nr = h.Nr"))
         ' each: Eingelesen, Mobil importiert, and the pickup confirmed (the waiting file is gone)
-        Assert.Equal("Auftrag 990,BuO_Auftrag 700,WaBericht 90001", U.Wert("hw_projekt", "SELECT GROUP_CONCAT(CONCAT(Tabelle, ' ', KeyID) ORDER BY Tabelle) FROM Mobilstatus WHERE Status = 'Eingelesen'"))
-        Assert.Equal("3", U.Wert("hw_projekt", "SELECT COUNT(*) FROM MobilStatusBelege WHERE Status = 'Mobil importiert'"))
-        Assert.False(File.Exists(a) OrElse File.Exists(w) OrElse File.Exists(b))
+        Assert.Equal("Auftrag 990,BuO_Auftrag 700,WaBericht 90001,WaBericht 90002", U.Wert("hw_projekt", "SELECT GROUP_CONCAT(CONCAT(Tabelle, ' ', KeyID) ORDER BY Tabelle, KeyID) FROM Mobilstatus WHERE Status = 'Eingelesen'"))
+        Assert.Equal("4", U.Wert("hw_projekt", "SELECT COUNT(*) FROM MobilStatusBelege WHERE Status = 'Mobil importiert'"))
+        Assert.False(File.Exists(a) OrElse File.Exists(w) OrElse File.Exists(w2) OrElse File.Exists(b))
     End Sub
 
     <Fact>
@@ -94,12 +95,17 @@ Public Class ImportTests
         Dim ds As New DataSet
         Tabelle(ds, "DokumentDatei", "DateiGUID,AuftragNr,DatumZeit,DateiEndung,DateiBez,DateiKByte,DateiName,Daten", {"d1", "W500", "14.12.2026 15:30:00", "txt", "Aufmaß", "1", "aufmass.txt", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("3,5 m Rohr"))})
         Dim Datei As String = Bereitlegen("Dokumente", "d1", ds)
+        ' a document whose date can't be read is not stored, so it stays waiting
+        ds.Tables(0).Rows(0).ItemArray = {"d2", "W500", "14.12.2026", "txt", "Foto", "1", "foto.txt", ""}
+        Dim Datei2 As String = Bereitlegen("Dokumente", "d2", ds)
 
         U.ImportLaufen()
 
         Assert.Equal("3,5 m Rohr", File.ReadAllText(Path.Combine(U.ErpPfad, "Daten", "Dokumente", "Dok2026", "12-14", "aufmass.txt")))
         Assert.Equal("WaBericht|500|Dok2026\12-14\aufmass.txt", U.Wert("hw_briefe", "SELECT CONCAT(Belegart, '|', BelegNr, '|', DateiName) FROM DokumentDateien WHERE DateiNr = 'd1'"))
         Assert.False(File.Exists(Datei))
+        Assert.True(File.Exists(Datei2))
+        Assert.Equal("d1", U.Wert("hw_projekt", "SELECT GROUP_CONCAT(KeyID) FROM Mobilstatus WHERE Status = 'Eingelesen'"))
     End Sub
 
     <Fact>
