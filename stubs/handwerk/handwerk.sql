@@ -110,8 +110,6 @@ CREATE TABLE Arbeitsbericht (ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, GUID VA
  Datum DATETIME NULL, VonZeit DATETIME NULL, BisZeit DATETIME NULL, Pause DATETIME NULL, Stunden DOUBLE NULL,
  LohnartNr VARCHAR(20) NULL, KzStd TINYINT NULL, LohnGrp INT NULL, LohnProStd DOUBLE NULL, EKLohn DOUBLE NULL,
  LohnProStdGes DOUBLE NULL, DMGesamt DOUBLE NULL);
-USE hw_blgeinst;
-CREATE VIEW Arbeitsbericht AS SELECT * FROM hw_arbeit.Arbeitsbericht;
 
 -- ---------------------------------------------------------------- adressen: customers, staff, calendar
 USE hw_adressen;
@@ -193,7 +191,9 @@ CREATE TABLE BuO_AuftragStatusHistorie (ID INT NOT NULL AUTO_INCREMENT PRIMARY K
  Stoerungsart VARCHAR(100) NULL);
 CREATE VIEW Buo_AuftragPos AS SELECT * FROM BuO_AuftragPos;
 CREATE VIEW Buo_AuftragPosMat AS SELECT * FROM BuO_AuftragPosMat;
-CREATE VIEW Arbeitsbericht AS SELECT * FROM hw_arbeit.Arbeitsbericht;
+-- the working times as the order catalogue sees them: the wage type's KzStd comes from Lohnarten
+CREATE VIEW Arbeitsbericht AS SELECT ID, GUID, Belegart, BelegNr, ProjektID, MitarbeiterNr, Arbeiten, Datum, VonZeit, BisZeit,
+ Pause, Stunden, LohnartNr, LohnGrp, LohnProStd, EKLohn, LohnProStdGes, DMGesamt FROM hw_arbeit.Arbeitsbericht;
 CREATE VIEW Lohnarten AS SELECT * FROM hw_blgeinst.Lohnarten;
 CREATE VIEW Projekt AS SELECT * FROM hw_projekt.Projekt;
 

@@ -147,7 +147,7 @@ Public Class ImportTests
         Assert.Equal("00:30 133|00:00 19", U.Wert("hw_arbeit", "SELECT GROUP_CONCAT(CONCAT(TIME_FORMAT(Pause, '%H:%i'), ' ', IFNULL(DMGesamt, '-')) ORDER BY ID SEPARATOR '|') FROM Arbeitsbericht"))
         Assert.Equal("7,0", U.Wert("hw_adressen", "SELECT GROUP_CONCAT(MitarbeiterNr ORDER BY ID) FROM KalenderTermine"))
         Assert.Equal("2026,1", U.Wert("hw_auftrag", "SELECT GROUP_CONCAT(YEAR(StatusDatumZeit) ORDER BY ID) FROM BuO_AuftragStatusHistorie"))
-        Assert.Equal("85|14|20", U.Wert("hw_auftrag", "SELECT CONCAT(BelegVK, '|', BelegEKMat, '|', BelegEKFremd) FROM BuO_Auftrag WHERE Nr = 700"))
+        Assert.Equal("3.5|152|85|14|20", U.Wert("hw_auftrag", "SELECT CONCAT(BelegStunden, '|', BelegEKLohn, '|', BelegVK, '|', BelegEKMat, '|', BelegEKFremd) FROM BuO_Auftrag WHERE Nr = 700"))
     End Sub
 
     <Fact>
