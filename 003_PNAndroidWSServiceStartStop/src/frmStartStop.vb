@@ -37,7 +37,7 @@ Public Class frmStartStop
                 End If
             Next
         Catch ex As Exception
-            'Log the error
+            'Show the error
             MsgBox(ex.Message & " " & ex.StackTrace)
         End Try
 
@@ -56,7 +56,7 @@ Public Class frmStartStop
                 End If
             Next
         Catch ex As Exception
-            'Log the error
+            'Show the error
             MsgBox(ex.Message & " " & ex.StackTrace)
         End Try
 

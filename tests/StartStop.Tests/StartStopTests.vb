@@ -1,4 +1,4 @@
-' T1 to T3: the start/stop tool run as the monitor and the setup run it (mono PN_AndroidWS_Service_StartStop.exe
+' The start/stop tool run as the monitor and the setup run it (mono PN_AndroidWS_Service_StartStop.exe
 ' Start|Stop), against a test service registered in a registry folder of its own (SERVICECONTROL_DIR).
 Imports System.Diagnostics
 Imports System.IO
@@ -53,7 +53,7 @@ Public Class StartStopTests
     End Function
 
     <Fact>
-    Public Sub T1_Start_StartetDenDienstUndStartetEinenLaufendenNeu()
+    Public Sub Start_StartetDenDienstUndStartetEinenLaufendenNeu()
         Assert.True(Werkzeug("Start"))
         Dim iErster As Integer = Pid()
         Assert.Equal(ServiceControllerStatus.Running, Status())
@@ -67,7 +67,7 @@ Public Class StartStopTests
     End Sub
 
     <Fact>
-    Public Sub T2_Stop_BeendetDenDienst()
+    Public Sub Stop_BeendetDenDienst()
         Assert.True(Werkzeug("Start"))
         Dim iPid As Integer = Pid()
         Assert.True(Werkzeug("Stop"))
@@ -76,7 +76,7 @@ Public Class StartStopTests
     End Sub
 
     <Fact>
-    Public Sub T3_OhneArgument_EndetSofortUndStartetNichts()
+    Public Sub OhneArgument_EndetSofortUndStartetNichts()
         Assert.True(Werkzeug("", 15))
         Assert.Equal(ServiceControllerStatus.Stopped, Status())
     End Sub
