@@ -1926,28 +1926,28 @@ Module Export
 
             Try
                 For Each sTable As String In BelegArtList
-                    Dim sTableCopy As String = ""
+                    Dim sKatalog As String = ""
                     Select Case sTable
 
                         Case "Angebot"
-                            sTableCopy = MySQL_DB_Angebot
+                            sKatalog = MySQL_DB_Angebot
                         Case "Auftrag"
-                            sTableCopy = MySQL_DB_Auftrag
+                            sKatalog = MySQL_DB_Auftrag
                         Case "Rechnung"
-                            sTableCopy = MySQL_DB_Rechnung
+                            sKatalog = MySQL_DB_Rechnung
                         Case "Lieferschein"
-                            sTableCopy = MySQL_DB_Lieferschein
+                            sKatalog = MySQL_DB_Lieferschein
                         Case "Gutschrift"
-                            sTableCopy = MySQL_DB_Gutschrift
+                            sKatalog = MySQL_DB_Gutschrift
                         Case "Bestell"
-                            sTableCopy = MySQL_DB_Bestellung
+                            sKatalog = MySQL_DB_Bestellung
                         Case "WaBericht"
-                            sTableCopy = MySQL_DB_WaBericht
+                            sKatalog = MySQL_DB_WaBericht
                     End Select
 
-                    If sTableCopy = "" Then Debug.Print("stop")
+                    If sKatalog = "" Then Debug.Print("stop")
 
-                    Dim ConnTitel As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & sTableCopy & ";" & "port=" & Port & ";"
+                    Dim ConnTitel As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & sKatalog & ";" & "port=" & Port & ";"
                     Dim ConnPosTitel As New MySqlConnection(ConnTitel)
                     Dim CmdTitel As New MySqlCommand
                     Dim DaTitel As New MySqlDataAdapter
