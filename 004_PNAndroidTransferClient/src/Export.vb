@@ -1,8 +1,5 @@
 Imports System.Text.RegularExpressions
 Imports System.IO
-Imports System.Reflection
-Imports System.Security
-Imports System.Security.Cryptography
 Imports System.ComponentModel
 Imports Newtonsoft.Json
 Imports MySql.Data.MySqlClient
@@ -200,8 +197,6 @@ Module Export
         Try
 
             GetMobilSpool()
-
-            Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
 
             Dim Belegart As String = ""
             Dim Nr As String = ""
@@ -2056,7 +2051,6 @@ Module Export
 
             Dim ConnSpool As New MySqlConnection(sConnSpool)
 
-            Dim ds As New DataSet
             Dim bOk As Boolean = False
 
             Using ConnSpool
