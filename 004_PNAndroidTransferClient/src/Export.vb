@@ -1802,7 +1802,7 @@ Module Export
 
                 Next
 
-                If Status <> "" Then ' Dadurch werden alle nicht abzuustellen Aufträge automatisch gefiltert
+                If Status <> "" Then ' Dadurch werden alle nicht abzuarbeitenden Aufträge automatisch gefiltert
 
                     Dim dataString As String = JsonConvert.SerializeObject(ds, Formatting.Indented)
 
