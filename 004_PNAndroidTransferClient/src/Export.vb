@@ -1,8 +1,5 @@
 Imports System.Text.RegularExpressions
 Imports System.IO
-Imports System.Reflection
-Imports System.Security
-Imports System.Security.Cryptography
 Imports System.ComponentModel
 Imports Newtonsoft.Json
 Imports MySql.Data.MySqlClient
@@ -200,8 +197,6 @@ Module Export
         Try
 
             GetMobilSpool()
-
-            Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
 
             Dim Belegart As String = ""
             Dim Nr As String = ""
@@ -1807,7 +1802,7 @@ Module Export
 
                 Next
 
-                If Status <> "" Then ' Dadurch werden alle nicht abzuustellen Aufträge automatisch gefiltert
+                If Status <> "" Then ' Dadurch werden alle nicht abzuarbeitenden Aufträge automatisch gefiltert
 
                     Dim dataString As String = JsonConvert.SerializeObject(ds, Formatting.Indented)
 
@@ -1926,28 +1921,28 @@ Module Export
 
             Try
                 For Each sTable As String In BelegArtList
-                    Dim sTableCopy As String = ""
+                    Dim sKatalog As String = ""
                     Select Case sTable
 
                         Case "Angebot"
-                            sTableCopy = MySQL_DB_Angebot
+                            sKatalog = MySQL_DB_Angebot
                         Case "Auftrag"
-                            sTableCopy = MySQL_DB_Auftrag
+                            sKatalog = MySQL_DB_Auftrag
                         Case "Rechnung"
-                            sTableCopy = MySQL_DB_Rechnung
+                            sKatalog = MySQL_DB_Rechnung
                         Case "Lieferschein"
-                            sTableCopy = MySQL_DB_Lieferschein
+                            sKatalog = MySQL_DB_Lieferschein
                         Case "Gutschrift"
-                            sTableCopy = MySQL_DB_Gutschrift
+                            sKatalog = MySQL_DB_Gutschrift
                         Case "Bestell"
-                            sTableCopy = MySQL_DB_Bestellung
+                            sKatalog = MySQL_DB_Bestellung
                         Case "WaBericht"
-                            sTableCopy = MySQL_DB_WaBericht
+                            sKatalog = MySQL_DB_WaBericht
                     End Select
 
-                    If sTableCopy = "" Then Debug.Print("stop")
+                    If sKatalog = "" Then Debug.Print("stop")
 
-                    Dim ConnTitel As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & sTableCopy & ";" & "port=" & Port & ";"
+                    Dim ConnTitel As String = "server=" & Server & ";" & "user=" & User & ";" & "pwd=" & PW & ";" & "database=" & sKatalog & ";" & "port=" & Port & ";"
                     Dim ConnPosTitel As New MySqlConnection(ConnTitel)
                     Dim CmdTitel As New MySqlCommand
                     Dim DaTitel As New MySqlDataAdapter
@@ -2056,7 +2051,6 @@ Module Export
 
             Dim ConnSpool As New MySqlConnection(sConnSpool)
 
-            Dim ds As New DataSet
             Dim bOk As Boolean = False
 
             Using ConnSpool
