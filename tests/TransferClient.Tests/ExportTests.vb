@@ -233,7 +233,7 @@ Public Class ExportTests
         Assert.Equal(0, Ungesendet())
     End Sub
 
-    ' D1: the service under mono-service reads Config.xml and hw2000.ini and exports on its timer.
+    ' The service under mono-service reads Config.xml and hw2000.ini and exports on its timer.
     <Fact>
     Public Sub Dienst_startet_exportiert_und_endet()
         For Each Datei As String In Directory.GetFiles(Path.Combine(U.Wurzel, "004_PNAndroidTransferClient", "src", "bin", "Release", "net48"))
