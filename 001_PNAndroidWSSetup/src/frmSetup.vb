@@ -248,7 +248,7 @@ Public Class frmSetup
 
                 ' Writing and then deleting a test file checks both write and delete rights,
                 ' inside the share access scope.
-                Using TestLog As New System.IO.StreamWriter(IO.Path.Combine(cEinst.UNC_DatenPfad, Convert.ToString("AndroidService_Test.txt")), True)
+                Using TestLog As New System.IO.StreamWriter(IO.Path.Combine(cEinst.UNC_DatenPfad, "AndroidService_Test.txt"), True)
                     TestLog.WriteLine("Test Setup")
                 End Using
 
