@@ -156,12 +156,7 @@ Public Class frmSetup
 
                 MessageBox.Show("Das Handwerk-Verzeichnis ist nicht korrekt", "Setup", MessageBoxButtons.OK)
                 lblHandwerkDir.Text = ""
-            Else
-
             End If
-
-        Else
-
 
         End If
 
