@@ -1,4 +1,4 @@
-' S1, S3 to S6 of the setup, called as frmSetup's worker calls them, on a copy of the sample ERP folder
+' The setup's jobs, called as frmSetup's worker calls them, on a copy of the sample ERP folder
 ' (stubs/handwerk/ERP) and with a service registry folder of its own (SERVICECONTROL_DIR).
 Imports System.ServiceProcess
 Imports PN_AndroidWS_Setup
@@ -33,14 +33,14 @@ Public Class SetupTests
     End Function
 
     <Fact>
-    Public Sub S1_GetCommandLines_NimmtDasErsteArgumentOhneAnfuehrungszeichen()
+    Public Sub GetCommandLines_NimmtDasErsteArgumentOhneAnfuehrungszeichen()
         cEinst.HandwerkDir = ""
         cEinst.GetCommandLines({"PN_AndroidWS_Setup.exe", """" & sErp & """", "x"})
         Assert.Equal(sErp, cEinst.HandwerkDir)
     End Sub
 
     <Fact>
-    Public Sub S3_S4_InstallUpdateUndUnInstall()
+    Public Sub InstallUpdateUndUnInstall()
         Dim sInstall As String = Path.Combine(sErp, "AndroidWS")
         install()
         Assert.True(cEinst.bSuccess, cEinst.ErrorText)
@@ -67,7 +67,7 @@ Public Class SetupTests
     End Sub
 
     <Fact>
-    Public Sub S3_OhneHandwerkVerzeichnis_FehlerUndNichtsInstalliert()
+    Public Sub OhneHandwerkVerzeichnis_FehlerUndNichtsInstalliert()
         For Each sDir As String In {"", sTemp}
             cEinst.HandwerkDir = sDir
             install()
@@ -79,21 +79,21 @@ Public Class SetupTests
     End Sub
 
     <Fact>
-    Public Sub S4_OhneInstallation_Fehler()
+    Public Sub OhneInstallation_Fehler()
         unInstall()
         Assert.False(cEinst.bSuccess)
         Assert.Contains("nicht installiert", cEinst.ErrorText)
     End Sub
 
     <Fact>
-    Public Sub S5_AlterBackupDienstNichtInstalliert_Fehler()
+    Public Sub AlterBackupDienstNichtInstalliert_Fehler()
         unInstallOldBackup()
         Assert.False(cEinst.bSuccess)
         Assert.Equal("Der alte Backup-Dienst PN_Backup_Service ist nicht installiert", cEinst.ErrorText)
     End Sub
 
     <Fact>
-    Public Sub S6_GetIniValues_LiestDenAbschnittUNC()
+    Public Sub GetIniValues_LiestDenAbschnittUNC()
         File.WriteAllLines(Path.Combine(sErp, "hw2000.ini"), {"[System]", "UNC_DatenPfad=falsch", "[UNC]", "UNC_ComputerName=srv", "UNC_Domain=dom", "UNC_User=ich", "UNC_PW=pw", "UNC_DatenPfad=" & sTemp})
         cEinst.GetIniValues()
         Assert.Equal({"srv", "dom", "ich", "pw", sTemp}, {cEinst.UNC_ComputerName, cEinst.UNC_Domain, cEinst.UNC_User, cEinst.UNC_PW, cEinst.UNC_DatenPfad})
