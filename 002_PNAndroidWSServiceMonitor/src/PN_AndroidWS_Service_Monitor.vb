@@ -122,7 +122,7 @@ Public Class PN_AndroidWS_Service_Monitor
     End Sub
     Private Sub PNAndroidWSServiceStartenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PNAndroidWSServiceStartenToolStripMenuItem.Click
         Try
-            Dim p As Process = System.Diagnostics.Process.Start(Path.Combine(ApplicationPath(), "PN_AndroidWS_Service_StartStop.exe"), """Start""")
+            System.Diagnostics.Process.Start(Path.Combine(ApplicationPath(), "PN_AndroidWS_Service_StartStop.exe"), """Start""")
 
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
@@ -132,7 +132,7 @@ Public Class PN_AndroidWS_Service_Monitor
     Private Sub PNAndroidWSServiceBeendenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PNAndroidWSServiceBeendenToolStripMenuItem.Click
 
         Try
-            Dim p As Process = System.Diagnostics.Process.Start(Path.Combine(ApplicationPath(), "PN_AndroidWS_Service_StartStop.exe"), """Stop""")
+            System.Diagnostics.Process.Start(Path.Combine(ApplicationPath(), "PN_AndroidWS_Service_StartStop.exe"), """Stop""")
 
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
@@ -142,7 +142,7 @@ Public Class PN_AndroidWS_Service_Monitor
     Private Sub FehlerdateiPrüfenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FehlerdateiPrüfenToolStripMenuItem.Click
         Try
             If File.Exists(Path.Combine(ApplicationPath(), "Error.txt")) = True Then
-                Dim p As Process = System.Diagnostics.Process.Start("notepad.exe", Path.Combine(ApplicationPath(), "Error.txt"))
+                System.Diagnostics.Process.Start("notepad.exe", Path.Combine(ApplicationPath(), "Error.txt"))
             Else
                 MessageBox.Show("Die Datei " & Path.Combine(ApplicationPath(), "Error.txt") & " konnte leider nicht gefunden werden", "ZENDAVIO AndroidWS Service Monitor", MessageBoxButtons.OK)
             End If
@@ -157,7 +157,7 @@ Public Class PN_AndroidWS_Service_Monitor
         Try
 
             If File.Exists(Path.Combine(ApplicationPath(), "Config.xml")) = True Then
-                Dim p As Process = System.Diagnostics.Process.Start("notepad.exe", Path.Combine(ApplicationPath(), "Config.xml"))
+                System.Diagnostics.Process.Start("notepad.exe", Path.Combine(ApplicationPath(), "Config.xml"))
             Else
                 MessageBox.Show("Die Datei " & Path.Combine(ApplicationPath(), "Config.xml") & " konnte leider nicht gefunden werden", "ZENDAVIO AndroidWS Service Monitor", MessageBoxButtons.OK)
             End If
@@ -347,8 +347,7 @@ Public Class PN_AndroidWS_Service_Monitor
 
                         If My.Computer.FileSystem.GetFiles(UpdatePfad).Count > 1 Then
                             DownloadVersion = ""
-                            Dim p As Process
-                            p = System.Diagnostics.Process.Start(Path.Combine(UpdatePfad, "PN_AndroidWS_Setup.exe"), """" & HandwerkPfad & """")
+                            System.Diagnostics.Process.Start(Path.Combine(UpdatePfad, "PN_AndroidWS_Setup.exe"), """" & HandwerkPfad & """")
 
                         End If
                     End If
