@@ -5,7 +5,6 @@ Imports System.Data
 
 Imports System.Threading
 Imports MySql.Data.MySqlClient
-Imports System.Text
 
 Imports PN_AndroidWS_Service_Monitor.TransferService
 
