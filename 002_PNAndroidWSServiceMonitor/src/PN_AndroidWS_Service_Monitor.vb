@@ -314,9 +314,9 @@ Public Class PN_AndroidWS_Service_Monitor
 
             If DownloadVersion <> "" Then
 
-                Dim Msg As MsgBoxResult = MessageBox.Show("Möchten Sie das aktuelle Update herunterladen?", "Update einspielen", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                Dim Msg As DialogResult = MessageBox.Show("Möchten Sie das aktuelle Update herunterladen?", "Update einspielen", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
-                If Msg = MsgBoxResult.Yes Then
+                If Msg = DialogResult.Yes Then
 
                     Dim ZipDateiName As String = "PN_Android_WS_Service_" & VerNummer & ".zip"
                     Dim UpdatePfad As String = Path.Combine(ApplicationPath(), "Update")
