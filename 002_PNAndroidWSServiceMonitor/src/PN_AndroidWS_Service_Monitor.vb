@@ -5,7 +5,6 @@ Imports System.Data
 
 Imports System.Threading
 Imports MySql.Data.MySqlClient
-Imports System.Text
 
 Imports PN_AndroidWS_Service_Monitor.TransferService
 
@@ -122,7 +121,7 @@ Public Class PN_AndroidWS_Service_Monitor
     End Sub
     Private Sub PNAndroidWSServiceStartenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PNAndroidWSServiceStartenToolStripMenuItem.Click
         Try
-            Dim p As Process = System.Diagnostics.Process.Start(Path.Combine(ApplicationPath(), "PN_AndroidWS_Service_StartStop.exe"), """Start""")
+            System.Diagnostics.Process.Start(Path.Combine(ApplicationPath(), "PN_AndroidWS_Service_StartStop.exe"), """Start""")
 
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
@@ -132,7 +131,7 @@ Public Class PN_AndroidWS_Service_Monitor
     Private Sub PNAndroidWSServiceBeendenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PNAndroidWSServiceBeendenToolStripMenuItem.Click
 
         Try
-            Dim p As Process = System.Diagnostics.Process.Start(Path.Combine(ApplicationPath(), "PN_AndroidWS_Service_StartStop.exe"), """Stop""")
+            System.Diagnostics.Process.Start(Path.Combine(ApplicationPath(), "PN_AndroidWS_Service_StartStop.exe"), """Stop""")
 
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
@@ -142,7 +141,7 @@ Public Class PN_AndroidWS_Service_Monitor
     Private Sub FehlerdateiPrüfenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FehlerdateiPrüfenToolStripMenuItem.Click
         Try
             If File.Exists(Path.Combine(ApplicationPath(), "Error.txt")) = True Then
-                Dim p As Process = System.Diagnostics.Process.Start("notepad.exe", Path.Combine(ApplicationPath(), "Error.txt"))
+                System.Diagnostics.Process.Start("notepad.exe", Path.Combine(ApplicationPath(), "Error.txt"))
             Else
                 MessageBox.Show("Die Datei " & Path.Combine(ApplicationPath(), "Error.txt") & " konnte leider nicht gefunden werden", "ZENDAVIO AndroidWS Service Monitor", MessageBoxButtons.OK)
             End If
@@ -157,7 +156,7 @@ Public Class PN_AndroidWS_Service_Monitor
         Try
 
             If File.Exists(Path.Combine(ApplicationPath(), "Config.xml")) = True Then
-                Dim p As Process = System.Diagnostics.Process.Start("notepad.exe", Path.Combine(ApplicationPath(), "Config.xml"))
+                System.Diagnostics.Process.Start("notepad.exe", Path.Combine(ApplicationPath(), "Config.xml"))
             Else
                 MessageBox.Show("Die Datei " & Path.Combine(ApplicationPath(), "Config.xml") & " konnte leider nicht gefunden werden", "ZENDAVIO AndroidWS Service Monitor", MessageBoxButtons.OK)
             End If
@@ -315,9 +314,9 @@ Public Class PN_AndroidWS_Service_Monitor
 
             If DownloadVersion <> "" Then
 
-                Dim Msg As MsgBoxResult = MessageBox.Show("Möchten Sie das aktuelle Update herunterladen?", "Update einspielen", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                Dim Msg As DialogResult = MessageBox.Show("Möchten Sie das aktuelle Update herunterladen?", "Update einspielen", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
-                If Msg = MsgBoxResult.Yes Then
+                If Msg = DialogResult.Yes Then
 
                     Dim ZipDateiName As String = "PN_Android_WS_Service_" & VerNummer & ".zip"
                     Dim UpdatePfad As String = Path.Combine(ApplicationPath(), "Update")
@@ -347,8 +346,7 @@ Public Class PN_AndroidWS_Service_Monitor
 
                         If My.Computer.FileSystem.GetFiles(UpdatePfad).Count > 1 Then
                             DownloadVersion = ""
-                            Dim p As Process
-                            p = System.Diagnostics.Process.Start(Path.Combine(UpdatePfad, "PN_AndroidWS_Setup.exe"), """" & HandwerkPfad & """")
+                            System.Diagnostics.Process.Start(Path.Combine(UpdatePfad, "PN_AndroidWS_Setup.exe"), """" & HandwerkPfad & """")
 
                         End If
                     End If
