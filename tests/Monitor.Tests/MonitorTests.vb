@@ -88,12 +88,12 @@ Public Class MonitorTests
         End Using
     End Sub
 
-    <Fact> Public Sub M1_Start_liest_Einstellungen_und_zeigt_Version()
+    <Fact> Public Sub Start_liest_Einstellungen_und_zeigt_Version()
         Assert.Equal("Version: 1.0.0.0", M.VersionToolStripMenuItem.Text)
         Assert.True(M.NotifyIcon1.Visible)
     End Sub
 
-    <Fact> Public Sub M2_Status_folgt_dem_Dienst()
+    <Fact> Public Sub Status_folgt_dem_Dienst()
         Dim Ordner As String = Directory.CreateDirectory(Path.Combine(Temp, "sc")).FullName
         File.WriteAllText(Path.Combine(Ordner, "PN_AndroidWS_Service.service"), Path.Combine(Install, "PN_AndroidTransferClient.exe"))
         Dim Farbe = Function() CType(M.StatusToolStripMenuItem.Image, Bitmap).GetPixel(8, 8).ToArgb()
@@ -119,7 +119,7 @@ Public Class MonitorTests
     <Theory>
     <InlineData("PNAndroidWSServiceStartenToolStripMenuItem_Click", "Start")>
     <InlineData("PNAndroidWSServiceBeendenToolStripMenuItem_Click", "Stop")>
-    Public Sub M3_M4_Menue_startet_das_Start_Stop_Programm(Handler As String, Befehl As String)
+    Public Sub Menue_startet_das_Start_Stop_Programm(Handler As String, Befehl As String)
         Dim Args As String = Attrappe(Path.Combine(Install, "PN_AndroidWS_Service_StartStop.exe"))
         Aufruf(M, Handler)
         Assert.Equal(Befehl, Warten(Args))
@@ -128,7 +128,7 @@ Public Class MonitorTests
     <Theory>
     <InlineData("FehlerdateiPrüfenToolStripMenuItem_Click", "Error.txt")>
     <InlineData("ConfigXMLÖffnenToolStripMenuItem_Click", "Config.xml")>
-    Public Sub M5_M7_Datei_oeffnet_im_Editor(Handler As String, Datei As String)
+    Public Sub Datei_oeffnet_im_Editor(Handler As String, Datei As String)
         File.AppendAllText(Path.Combine(Install, Datei), "")
         Dim Args As String = Attrappe(Path.Combine(Directory.CreateDirectory(Path.Combine(Temp, "bin")).FullName, "notepad.exe"))
         Dim PfadAlt As String = Environment.GetEnvironmentVariable("PATH")
@@ -141,7 +141,7 @@ Public Class MonitorTests
         End Try
     End Sub
 
-    <Fact> Public Sub M6_Historie_zeigt_Mobilstatus_neueste_zuerst()
+    <Fact> Public Sub Historie_zeigt_Mobilstatus_neueste_zuerst()
         Sql("INSERT INTO Mobilstatus (Tabelle, KeyID, Datum, MitArbNr, Status) VALUES ('Auftrag', 'mt_alt', @p0, 7, 'Gesendet'), ('Auftrag', 'mt_neu', @p1, 7, 'Eingelesen')", New DateTime(2099, 1, 1), New DateTime(2099, 1, 2))
         Try
             M.Show()
@@ -157,7 +157,7 @@ Public Class MonitorTests
     End Sub
 
     ' GetVer beim Stand-in (Adresse aus Stdrdwerte: Android_WSURL) mit drei Versionen.txt; falsches Passwort: Text bleibt
-    <Fact> Public Sub M8_Updatepruefung_zeigt_die_drei_Texte()
+    <Fact> Public Sub Updatepruefung_zeigt_die_drei_Texte()
         Dim Daten As String = Directory.CreateDirectory(Path.Combine(Temp, "ws")).FullName
         File.WriteAllText(Path.Combine(Daten, "Firmen.txt"), "1000;geheim")
         Dim p As Process = Starten("mono", """" & Path.Combine(Repo, "stubs", "TransferService", "bin", "Release", "net48", "TransferServiceStub.exe") & """ http://localhost:8733/TransferService """ & Daten & """")
