@@ -3,7 +3,6 @@ Option Infer On
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports System.Reflection
-Imports PN_AndroidTransferClient.WcfServiceCustomer1
 Imports MySql.Data
 Imports MySql.Data.MySqlClient
 Imports System.Runtime.InteropServices
@@ -125,7 +124,6 @@ Partial Module Import
     Public Function NeuePosNr(Belegart As String, ByVal TitelID As Long, ByVal iLen As Integer, ByVal lStep As Long) As String
         Try
             Dim _PosNr As String
-            Dim _FstNN As String
             Dim _conPos As MySqlConnection
             Dim _constrPos As String
             Dim dtPos As DataTable
@@ -133,7 +131,6 @@ Partial Module Import
 
             If lStep >= 10 Then iLen = 4
 
-            _FstNN = New String("@", iLen)
             If lStep = 0 Then lStep = 1
 
             _constrPos = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB_Auftrag & ";"
@@ -166,7 +163,7 @@ Partial Module Import
 
                     Call WriteErrorLog(ex.Message & " " & ex.StackTrace)
 
-                    Return CType(False, String)
+                    Return False
                 End Try
             End Using
 
@@ -322,7 +319,7 @@ Partial Module Import
 
             For Each _rAppoint In dt.Rows
                 Using _conAdresse
-                    Dim TabName As String, BelegNr As String
+                    Dim BelegNr As String
                     Dim MitarbeiterNr As Integer = 0
                     Dim MitarbText As String
                     Dim VonDatum As DateTime = Nothing
