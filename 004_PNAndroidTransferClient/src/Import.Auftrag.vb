@@ -388,8 +388,7 @@ Partial Module Import
                                         wsRequest.MitarbeiterNr = Mit_Nr
 
 
-                                        Dim Response As New TransferService.AuftragNrChangeResponse
-                                        Response = ws.SetNewAuftragNrFromFirma(wsRequest)
+                                        Dim Response As TransferService.AuftragNrChangeResponse = ws.SetNewAuftragNrFromFirma(wsRequest)
                                         ws.Close()
 
                                         ' A service error is only logged. The row is already

@@ -108,9 +108,7 @@ Partial Module Import
             dhrDok.PW = Ws_Firma_PW
             dhrDok.MitarbeiterNr = 0
 
-            Dim AufListResponse As New TransferService.Firma_DokumenteListeResponse
-
-            AufListResponse = dataTransfer.GetDokumenteFirma(dhrDok)
+            Dim AufListResponse As TransferService.Firma_DokumenteListeResponse = dataTransfer.GetDokumenteFirma(dhrDok)
 
             If AufListResponse.ErrorNr = 0 Then
                 ' If List is Nothing, this line throws and the outer Catch ends the run after
@@ -125,7 +123,6 @@ Partial Module Import
                         dhrDok.FirmaNr = Ws_Firma_User
                         dhrDok.PW = Ws_Firma_PW
 
-                        dhsDok = New TransferService.DokumentResponse
                         dhsDok = dataTransfer.DokumentFromServerToFirma(dhrDok)
 
                         ' Items whose Daten is Nothing or empty are skipped and get no pickup
@@ -138,8 +135,6 @@ Partial Module Import
 
                                     Dim resultDataSet As DataSet = JsonConvert.DeserializeObject(Of DataSet)(dhsDok.Daten)
 
-                                    Dim AuftragNr As String = dhsDok.AuftragNr
-
                                     ' Only a stored document is recorded and its pickup confirmed;
                                     ' any other stays waiting at the service for the next run.
                                     If ImportDo_SyncDokument(resultDataSet.Tables("DokumentDatei")) Then
@@ -147,8 +142,7 @@ Partial Module Import
                                         MobilStatus_Add("DokumentDateien", strDokID, dhsDok.MitarbeiterNr, "Eingelesen")
                                         MobilStatusBelege_Add("DokumentDateien", strDokID, dhsDok.MitarbeiterNr, "Mobil importiert", 0)
 
-                                        Dim dhsDokOK As New TransferService.DokumentResponse
-                                        dhsDokOK = dataTransfer.SetFirmaDokumentAbgeholtOK(dhrDok)
+                                        dataTransfer.SetFirmaDokumentAbgeholtOK(dhrDok)
 
                                     End If
 
@@ -414,9 +408,7 @@ Partial Module Import
             dhr.PW = Ws_Firma_PW
             dhr.MitarbeiterNr = 0
 
-            Dim AufListResponse As New TransferService.Firma_AuftragsListeResponse
-
-            AufListResponse = dataTransfer.GetAuftraegeFirma(dhr)
+            Dim AufListResponse As TransferService.Firma_AuftragsListeResponse = dataTransfer.GetAuftraegeFirma(dhr)
 
             If AufListResponse.ErrorNr = 0 Then
                 If AufListResponse.List.Length > 0 Then
@@ -428,7 +420,6 @@ Partial Module Import
                         dhr.FirmaNr = Ws_Firma_User
                         dhr.PW = Ws_Firma_PW
 
-                        dhs = New TransferService.AuftragResponse
                         dhs = dataTransfer.AuftragFromServerToFirma(dhr)
 
                         If dhs.Daten IsNot Nothing Then
@@ -519,13 +510,10 @@ Partial Module Import
 
                                                 WriteAuftragStatusGesendet(projNrInt, tableNameTyp, "Mobil importiert")
 
-                                                Dim dhsOK As New TransferService.AuftragResponse
-
-
                                                 ' The confirmation uses dhr, which carries this
                                                 ' order's AuftragNr. Any exception in the steps
                                                 ' above lands in the Catch and skips it.
-                                                dhsOK = dataTransfer.SetFirmaAuftragAbgeholtOK(dhr)
+                                                dataTransfer.SetFirmaAuftragAbgeholtOK(dhr)
 
                                             End If
                                         End If
