@@ -262,27 +262,27 @@ Partial Module Import
         Try
             Dim SQL_DB As String
             SQL_DB = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB_Arbeit & ";"
-            Dim MySqlConnection_BlgEinst As New MySqlConnection(SQL_DB)
+            Dim MySqlConnection_Arbeit As New MySqlConnection(SQL_DB)
 
             Dim SelectTable As New DataTable
-            Using conn = MySqlConnection_BlgEinst
+            Using conn = MySqlConnection_Arbeit
                 'SELECT Query
                 Dim SelectQuery As String = "SELECT * From Arbeitsbericht WHERE GUID = @GUID"
                 'SELECT Command
-                Using SelectCommand As New MySqlCommand(SelectQuery, MySqlConnection_BlgEinst)
+                Using SelectCommand As New MySqlCommand(SelectQuery, MySqlConnection_Arbeit)
                     SelectCommand.Parameters.AddWithValue("@GUID", ArbeitszeitGUID)
                     'SELECT Table füllen
                     Try
-                        MySqlConnection_BlgEinst.Open()
+                        MySqlConnection_Arbeit.Open()
 
                         Dim SelectDataAdapter As New MySqlDataAdapter(SelectCommand)
                         Dim SelectSqlBuilder As New MySqlCommandBuilder(SelectDataAdapter)
                         SelectDataAdapter.Fill(SelectTable)
                         SelectDataAdapter.Dispose()
-                        MySqlConnection_BlgEinst.Close()
+                        MySqlConnection_Arbeit.Close()
                     Catch ex As Exception
                         ' Connection failed
-                        If Not MySqlConnection_BlgEinst.State = ConnectionState.Closed Then MySqlConnection_BlgEinst.Close()
+                        If Not MySqlConnection_Arbeit.State = ConnectionState.Closed Then MySqlConnection_Arbeit.Close()
                         WriteErrorLog(ex.Message & " " & ex.StackTrace)
                         Return False
                     End Try
@@ -309,20 +309,15 @@ Partial Module Import
                 Else
                     LohnGrp = GetValueFromTable("Mitarb", "LohnGrp", "Nr = " & row("MitarbeiterNr").ToString, MySQL_DB_Adressen)
                 End If
-                If LohnGrp = 0 Then
-                    Dim LohnGrpText As String = LohnGrp
-                    Dim LohnG As Integer = Val(row("LohnGrp").ToString)
-                    Integer.TryParse(LohnGrpText, LohnG)
-                End If
                 Dim Lohn As Double
                 Dim EKLohn As Double
-                Dim Fzg_ArbeitskostenProStd As Integer = 99
-                Dim EKReparaturMaterialGes As Double = 0
-                Dim EKReparaturMaterial As Double = 0
-                Dim EKArbeitsZeit As Double = 0
-                Dim EKArbeitszeitGes As Double = 0
-                Dim EKArbeitszeitProStd As Double = 0
-                Call Arbeitszeit_GetLohn(Fzg_ArbeitskostenProStd, LohnGrp, Text, Lohn, EKReparaturMaterialGes, EKReparaturMaterial, EKArbeitsZeit, EKLohn, EKArbeitszeitGes, EKArbeitszeitProStd)
+                Dim HauptLohnGrp As Integer = 99
+                Dim Aufschlag1 As Double = 0
+                Dim EK2 As Double = 0
+                Dim Aufschlag2 As Double = 0
+                Dim AufschlagLohnProStd As Double = 0
+                Dim VKLohnProStd As Double = 0
+                Call Arbeitszeit_GetLohn(HauptLohnGrp, LohnGrp, Text, Lohn, Aufschlag1, EK2, Aufschlag2, EKLohn, AufschlagLohnProStd, VKLohnProStd)
                 If Not IsDBNull(row("LohnartNr")) Then LohnartNrStunde = row("LohnartNr").ToString
                 Dim KzStd As Integer
                 If Not IsDBNull(row("KzStd")) Then Integer.TryParse(row("KzStd"), KzStd)
@@ -350,16 +345,12 @@ Partial Module Import
                     If Len(Text) Then ArbeitSpeicher = Text
                 End If
 
-                Dim SQL_DB_Arbeitszeit As String
-                SQL_DB_Arbeitszeit = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & MySQL_DB_BlgEinst & ";"
-                Dim MySqlConnection_Arbeitszeit As New MySqlConnection(SQL_DB_Arbeitszeit)
-
-                Using conn = MySqlConnection_BlgEinst
+                Using conn = MySqlConnection_Arbeit
                     'SELECT Query
                     Dim SelectQuery As String = "UPDATE Arbeitsbericht SET LohnartNr=@LohnartNr, LohnGrp=@LohnGrp, LohnProStd=@LohnProStd, EKLohn=@EKLohn, LohnProStdGes=@LohnProStdGes, DMGesamt=@DMGesamt, Arbeiten=@Arbeiten " &
                                                 " WHERE GUID = @GUID "
                     'SELECT Command
-                    Using SelectCommand As New MySqlCommand(SelectQuery, MySqlConnection_BlgEinst)
+                    Using SelectCommand As New MySqlCommand(SelectQuery, MySqlConnection_Arbeit)
                         SelectCommand.Parameters.AddWithValue("@GUID", ArbeitszeitGUID)
                         SelectCommand.Parameters.AddWithValue("@LohnartNr", LohnartNrStunde)
                         SelectCommand.Parameters.AddWithValue("@LohnGrp", LohnGrp)
@@ -371,12 +362,12 @@ Partial Module Import
 
                         'SELECT Table füllen
                         Try
-                            MySqlConnection_BlgEinst.Open()
+                            MySqlConnection_Arbeit.Open()
                             SelectCommand.ExecuteScalar()
-                            MySqlConnection_BlgEinst.Close()
+                            MySqlConnection_Arbeit.Close()
                         Catch ex As Exception
                             ' Connection failed
-                            If Not MySqlConnection_BlgEinst.State = ConnectionState.Closed Then MySqlConnection_BlgEinst.Close()
+                            If Not MySqlConnection_Arbeit.State = ConnectionState.Closed Then MySqlConnection_Arbeit.Close()
                             WriteErrorLog(ex.Message & " " & ex.StackTrace)
                         End Try
                     End Using
