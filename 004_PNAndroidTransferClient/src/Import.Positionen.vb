@@ -343,14 +343,14 @@ Partial Module Import
                 sAuftragNr = builder.ToString
 
                 Dim dtPosCheck As New DataTable
-                Dim sPosGuf As String = ""
+                Dim sPosGUID As String = ""
                 Dim strSQL As String = "SELECT posGUID FROM " & SQL_TableName & "Pos WHERE posGUID = @PosGUID"
 
                 Using myCommand As New MySqlCommand(strSQL, conn)
                     If Not IsDBNull(row("PosGUID")) Then
-                        sPosGuf = row("PosGUID").ToString
+                        sPosGUID = row("PosGUID").ToString
                     End If
-                    myCommand.Parameters.AddWithValue("@PosGUID", sPosGuf)
+                    myCommand.Parameters.AddWithValue("@PosGUID", sPosGUID)
 
                     Dim adap As MySqlDataAdapter
                     Dim build As MySqlCommandBuilder
@@ -521,7 +521,7 @@ Partial Module Import
                         myCommand.Parameters.AddWithValue("@ParentID", 0)
                         myCommand.Parameters.AddWithValue("@EKMat", dEK)
                         myCommand.Parameters.AddWithValue("@VKMat", dVK)
-                        myCommand.Parameters.AddWithValue("@PosGUID", sPosGuf)
+                        myCommand.Parameters.AddWithValue("@PosGUID", sPosGUID)
                     Else
                         ' A VPE of 0, including a null or non-numeric one, is stored as 1 in the
                         ' BuO table only.
@@ -546,7 +546,7 @@ Partial Module Import
                         myCommand.Parameters.AddWithValue("@VK", dVK)
                         ' PE and SchadenLfdNr are always written as 1, whatever the device sent.
                         myCommand.Parameters.AddWithValue("@PE", 1)
-                        myCommand.Parameters.AddWithValue("@PosGUID", sPosGuf)
+                        myCommand.Parameters.AddWithValue("@PosGUID", sPosGUID)
                         myCommand.Parameters.AddWithValue("@SchadenLfdNr", 1)
                     End If
 
