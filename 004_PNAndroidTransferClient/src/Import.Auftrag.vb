@@ -38,7 +38,7 @@ Partial Module Import
                     Dim da As MySqlDataAdapter
                     Dim comBuilder As MySqlCommandBuilder
 
-                    Dim CMR, Kategorie, AuftragErteiltdurch, AuftragErteiltdurchTel, KdnSuchbegriff, KdnName1, KdnName2, KdnName3, KdnStrasse, KdnPLZ, KdnOrt, KdnAnsprechpartner, KdnTel1, KdnTel2, KdnTel3, KdnMail, Objekt, Montagestelle As String
+                    Dim AuftragTyp, Kategorie, AuftragErteiltdurch, AuftragErteiltdurchTel, KdnSuchbegriff, KdnName1, KdnName2, KdnName3, KdnStrasse, KdnPLZ, KdnOrt, KdnAnsprechpartner, KdnTel1, KdnTel2, KdnTel3, KdnMail, Objekt, Montagestelle As String
                     Dim ObjSuchbegriff, ObjName1, ObjName2, ObjName3, ObjStrasse, ObjPLZ, ObjOrt, ObjAnsprechpartner, ObjTel1, ObjTel2, ObjTel3, ObjMail As String
                     Dim NrtempMobil, Status, StatusU As String
                     Dim KdnNr As Integer
@@ -103,10 +103,10 @@ Partial Module Import
                     If Not IsDBNull(row("Kategorie")) Then Kategorie = row("Kategorie").ToString
 
                     'Auftragstyp
-                    CMR = ""
-                    ' CMR drives the rest of the function. "B" is a fault report kept in
+                    AuftragTyp = ""
+                    ' AuftragTyp drives the rest of the function. "B" is a fault report kept in
                     ' BuO_Auftrag, and "A" and "W" select the ProjektID of a new order.
-                    If Not IsDBNull(row("AuftragTyp")) Then CMR = row("AuftragTyp").ToString
+                    If Not IsDBNull(row("AuftragTyp")) Then AuftragTyp = row("AuftragTyp").ToString
 
                     'Auftragstext
                     Dim Vortext, Vortext2 As String
@@ -263,7 +263,7 @@ Partial Module Import
                         If dtTemp.Rows.Count = 0 Then
                             ' New fault reports are not inserted. The function returns False
                             ' without writing anything or logging.
-                            If CMR = "B" Then
+                            If AuftragTyp = "B" Then
                                 Return False
                             Else
                                 sqlstr = "INSERT INTO " & SQL_TableName & " (Nr, Datum, Abgeschlossen, Kategorie, Vortext2, Notiz, Sachbearbeiter, MitarbNr, AuftragErteiltdurch, KundenNr, Matchcode, Name1, Name2, " &
@@ -279,11 +279,11 @@ Partial Module Import
                                 oldAuftrNr = aufNr
                                 ' aufNr is replaced before @Nr is bound below, so the insert and
                                 ' the web service call both use the new number.
-                                aufNr = getAuftragNr(CMR)
+                                aufNr = getAuftragNr(AuftragTyp)
                                 isNew = True
                             End If
                         Else
-                            If Not CMR = "B" Then
+                            If Not AuftragTyp = "B" Then
                                 ' An existing order is updated in place under its current number.
                                 ' ProjektID and NrTempMobil are left as stored, apart from
                                 ' NrTempMobil in the SET list.
@@ -312,9 +312,9 @@ Partial Module Import
                             ' "W".
                             If isNew Then
                                 'projektID
-                                If CMR = "A" Then
+                                If AuftragTyp = "A" Then
                                     comm.Parameters.AddWithValue("@ProjektID", 1)
-                                ElseIf CMR = "W" Then
+                                ElseIf AuftragTyp = "W" Then
                                     comm.Parameters.AddWithValue("@ProjektID", 2)
                                 End If
                             End If
@@ -325,7 +325,7 @@ Partial Module Import
                             comm.Parameters.AddWithValue("@Kategorie", Kategorie)
                             ' The parameters bound here must match the chosen SQL text. @Vortext
                             ' and @NrTempMobil appear only in the non-"B" statements.
-                            If Not CMR = "B" Then
+                            If Not AuftragTyp = "B" Then
                                 comm.Parameters.AddWithValue("@Vortext", Vortext)
                                 comm.Parameters.AddWithValue("@NrTempMobil", NrtempMobil)
                             End If
@@ -335,7 +335,7 @@ Partial Module Import
                             comm.Parameters.AddWithValue("@MitarbNr", MitarbNr)
                             comm.Parameters.AddWithValue("@AuftragErteiltdurch", AuftragErteiltdurch)
                             ' Only the BuO_Auftrag update uses the caller's phone number.
-                            If CMR = "B" Then
+                            If AuftragTyp = "B" Then
                                 comm.Parameters.AddWithValue("@AuftragErteiltdurchTel", AuftragErteiltdurchTel)
                             End If
                             comm.Parameters.AddWithValue("@KundenNr", KdnNr)
@@ -373,7 +373,7 @@ Partial Module Import
                                 ' Only inserted orders report their renumbering. A new "B" row
                                 ' never gets here because it returned earlier.
                                 If isNew = True Then
-                                    If Not CMR = "B" Then
+                                    If Not AuftragTyp = "B" Then
                                         ' The endpoint configuration name must exist in the client
                                         ' configuration. Ws_URL supplies the address.
                                         Dim ws As New TransferService.TransferServiceClient("BasicHttpBinding_ITransferService", Ws_URL)
