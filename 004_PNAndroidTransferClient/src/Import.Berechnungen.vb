@@ -1,8 +1,6 @@
 Imports System
 Imports System.Data
 Imports MySql.Data.MySqlClient
-Imports System.ServiceProcess
-Imports System.ServiceModel
 Partial Module Import
 
 

@@ -1,5 +1,3 @@
-Imports System.Data.SqlClient
-Imports System.ServiceModel
 Imports MySql.Data.MySqlClient
 
 Partial Module Import

@@ -1,7 +1,4 @@
-Imports System.Data.SqlClient
 Imports MySql.Data.MySqlClient
-Imports Newtonsoft.Json
-Imports Newtonsoft.Json.Linq
 Imports System.Globalization
 Imports System.Text
 

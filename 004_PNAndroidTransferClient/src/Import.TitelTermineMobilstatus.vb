@@ -1,14 +1,7 @@
 Option Explicit On
 Option Infer On
-Imports System.Data.SqlClient
-Imports System.Data.OleDb
-Imports System.Reflection
-Imports MySql.Data
 Imports MySql.Data.MySqlClient
-Imports System.Runtime.InteropServices
 Imports System.Text
-Imports Newtonsoft
-Imports Newtonsoft.Json
 
 Partial Module Import
 
