@@ -1,4 +1,4 @@
-' The import jobs of the transfer service (004): device orders (D9) and documents (D10) left waiting in the
+' The import jobs of the transfer service (004): device orders and documents left waiting in the
 ' web-service stand-in, read through ImportDo as the service calls it.
 Imports Newtonsoft.Json
 
